@@ -1,0 +1,33 @@
+Option Strict On
+Option Explicit On
+
+
+Partial Public Class RegListing_Hope
+
+    '''<summary>
+    '''ExportCSV control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents ExportCSV As Global.System.Web.UI.WebControls.Button
+
+    '''<summary>
+    '''ExportRaw control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents ExportRaw As Global.System.Web.UI.WebControls.Button
+
+    '''<summary>
+    '''Refresh control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents Refresh As Global.System.Web.UI.WebControls.Button
+End Class
