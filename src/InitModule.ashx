@@ -1,0 +1,1 @@
+<%@ WebHandler Language="VB" CodeBehind="InitModule.ashx.vb" Class="iEventAttendance.InitModule" %>
