@@ -190,11 +190,12 @@ Public Class Interpreter
         Return Cmd
     End Function
 
-    Private Function ReadRows(ByVal Cmd As NpgsqlCommand, ByRef ColumnNames As List(Of String)) As List(Of Object())
+    Private Function ReadRows(ByVal Cmd As NpgsqlCommand, ByRef ColumnNames As List(Of String), Optional ByVal ColumnTypes As List(Of String) = Nothing) As List(Of Object())
         Dim Rows As New List(Of Object())
         Try
             Using R As NpgsqlDataReader = Cmd.ExecuteReader()
                 ColumnNames = Enumerable.Range(0, R.FieldCount).Select(Function(i) R.GetName(i)).ToList()
+                If ColumnTypes IsNot Nothing Then ColumnTypes.AddRange(Enumerable.Range(0, R.FieldCount).Select(Function(i) R.GetDataTypeName(i)))
                 While R.Read()
                     Dim Row(R.FieldCount - 1) As Object
                     R.GetValues(Row)
@@ -355,7 +356,8 @@ Public Class Interpreter
         Dim T As New PgTranslator(St.ScriptTokenStream, Me)
         Dim Sql As String = T.Translate(St)
         Dim PgNames As List(Of String) = Nothing
-        Dim Rows = ReadRows(Command(Sql, T.Vars, S), PgNames)
+        Dim RS As New ResultSet
+        Dim Rows = ReadRows(Command(Sql, T.Vars, S), PgNames, RS.Types)
         RowCount = Rows.Count
         If T.Assigned.Count > 0 Then
             If Rows.Count > 0 Then
@@ -366,7 +368,7 @@ Public Class Interpreter
             End If
             Return
         End If
-        Dim RS As New ResultSet With {.Rows = Rows}
+        RS.Rows = Rows
         RS.Names.AddRange(ResultNames(St, PgNames))
         Reply.Items.Add(RS)
         Reply.AddDone(RowCount, True, S.InProc)

@@ -19,6 +19,8 @@ End Class
 ''' <summary>A result set to send: column names and rows of .NET values (DBNull for NULL).</summary>
 Public Class ResultSet
     Public Names As New List(Of String)
+    ''' <summary>PostgreSQL's type name of each column, for the type of a column of NULLs.</summary>
+    Public Types As New List(Of String)
     Public Rows As New List(Of Object())
 End Class
 
@@ -151,6 +153,7 @@ Public Class TdsSession
         Dim W As New TokenWriter
         W.EnvChange(1, "iContact", "master")
         W.EnvChange(4, PacketSize.ToString(), PacketSize.ToString())
+        W.CollationChange()
         Dim Ack As New TokenWriter
         Ack.Byte1(1)
         Ack.Raw({&H74, 0, 0, 4})
@@ -446,6 +449,16 @@ Public Class TokenWriter
         Raw(Body.ToArray())
     End Sub
 
+    ''' <summary>ENVCHANGE of the default collation, which SqlClient uses for string parameters.</summary>
+    Public Sub CollationChange()
+        Byte1(&HE3)
+        UInt16(8)
+        Byte1(7)
+        Byte1(5)
+        Raw(Collation)
+        Byte1(0)
+    End Sub
+
     Public Sub WriteError(ByVal E As SqlError)
         Dim Body As New TokenWriter
         Body.Raw(BitConverter.GetBytes(E.Number))
@@ -470,10 +483,18 @@ Public Class TokenWriter
         Text
     End Enum
 
-    Private Shared Function KindOf(ByVal Values As IEnumerable(Of Object)) As Kind
+    Private Shared Function KindOf(ByVal Values As IEnumerable(Of Object), ByVal PgType As String) As Kind
         Dim Found As Object = Values.FirstOrDefault(Function(V) Not IsDBNull(V) AndAlso V IsNot Nothing)
         Select Case True
-            Case Found Is Nothing : Return Kind.Text
+            Case Found Is Nothing
+                Select Case PgType.Split("("c)(0)
+                    Case "integer", "smallint", "bigint" : Return Kind.Int4
+                    Case "boolean" : Return Kind.Bit
+                    Case "numeric" : Return Kind.Dec
+                    Case "double precision", "real" : Return Kind.Float
+                    Case "timestamp without time zone", "timestamp with time zone", "date" : Return Kind.DateTime
+                End Select
+                Return Kind.Text
             Case TypeOf Found Is Integer, TypeOf Found Is Short, TypeOf Found Is Byte : Return Kind.Int4
             Case TypeOf Found Is Long
                 Return If(Values.All(Function(V) IsDBNull(V) OrElse V Is Nothing OrElse (CLng(V) >= Integer.MinValue AndAlso CLng(V) <= Integer.MaxValue)), Kind.Int4, Kind.Int8)
@@ -495,7 +516,7 @@ Public Class TokenWriter
         For c As Integer = 0 To RS.Names.Count - 1
             Dim Col As Integer = c
             Dim Column = RS.Rows.Select(Function(R) R(Col))
-            Kinds.Add(KindOf(Column))
+            Kinds.Add(KindOf(Column, If(c < RS.Types.Count, RS.Types(c), "")))
             Scales.Add(If(Kinds(c) = Kind.Dec, Column.Where(Function(V) TypeOf V Is Decimal).Select(Function(V) ScaleOf(CDec(V))).DefaultIfEmpty(0).Max(), 0))
         Next
         Byte1(&H81)
