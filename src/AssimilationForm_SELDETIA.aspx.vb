@@ -319,7 +319,7 @@ SELECT @FollowupContactID;"
 #End Region
 
     Protected Sub PostalCode_TextChanged(sender As Object, e As EventArgs) Handles PostalCode.TextChanged
-        iContact.iContact.GetAddressFromCountryPostalCode(Country.SelectedValue, PostalCode.Text, AddrP1.Text, AddrP2.Text, AddrP3.Text, AddrP4.Text, "")
+        Impression.GetAddressFromCountryPostalCode(Country.SelectedValue, PostalCode.Text, AddrP1.Text, AddrP2.Text, AddrP3.Text, AddrP4.Text, "")
         AddrP2.Focus()
     End Sub
 

@@ -438,7 +438,7 @@ Public Class AssimilationForm_ZALVETRO_
     End Function
 
     Protected Sub PostalCode_TextChanged(sender As Object, e As EventArgs) Handles PostalCode.TextChanged
-        iContact.iContact.GetAddressFromCountryPostalCode(Country.SelectedValue, PostalCode.Text, AddrP1.Text, AddrP2.Text, AddrP3.Text,
+        Impression.GetAddressFromCountryPostalCode(Country.SelectedValue, PostalCode.Text, AddrP1.Text, AddrP2.Text, AddrP3.Text,
                                                  AddrP4.Text, "")
 
         AddrP2.Focus()

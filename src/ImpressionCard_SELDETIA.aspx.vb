@@ -647,7 +647,7 @@ L0:
 
         If Country.SelectedValue = Nothing Then Country.SelectedValue = "Singapore"
         CountryS = Country.SelectedValue
-        Call Impression.GetAddressFromCountryPostalCode(CountryS, PostalCode.Text, AddrP1.Text, AddrP2.Text, AddrP3.Text, AddrP4.Text)
+        Call Impression.GetAddressFromCountryPostalCode(CountryS, PostalCode.Text, AddrP1.Text, AddrP2.Text, AddrP3.Text, AddrP4.Text, "")
         AddrP2.Focus()
     End Sub
 

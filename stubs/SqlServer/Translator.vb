@@ -31,7 +31,7 @@ Public Class PgTranslator
                 TypeOf node Is DataTypeReference OrElse TypeOf node Is ColumnDefinition OrElse TypeOf node Is SelectScalarExpression OrElse
                 TypeOf node Is SelectSetVariable OrElse TypeOf node Is LikePredicate OrElse TypeOf node Is LeftFunctionCall OrElse
                 TypeOf node Is RightFunctionCall OrElse TypeOf node Is IIfCall OrElse TypeOf node Is ParameterlessCall OrElse
-                TypeOf node Is GlobalVariableExpression OrElse TypeOf node Is PivotedTableReference OrElse
+                TypeOf node Is GlobalVariableExpression OrElse TypeOf node Is PivotedTableReference OrElse TypeOf node Is GlobalFunctionTableReference OrElse
                 (Q IsNot Nothing AndAlso Q.TopRowFilter IsNot Nothing) OrElse (D IsNot Nothing AndAlso D.FromClause IsNot Nothing) Then
                 Found.Add(node)
             End If
@@ -303,6 +303,12 @@ Public Class PgTranslator
                 End Select
             Case TypeOf Node Is PivotedTableReference
                 Return PivotSql(CType(Node, PivotedTableReference))
+            Case TypeOf Node Is GlobalFunctionTableReference
+                Dim G = CType(Node, GlobalFunctionTableReference)
+                If Not G.Name.Value.Equals("STRING_SPLIT", StringComparison.OrdinalIgnoreCase) Then Throw New SqlError(40000, "The SQL Server stand-in does not support " & G.Name.Value)
+                Dim A = Args(G.Parameters)
+                Return "(SELECT t.v AS value, CAST(t.o AS integer) AS ordinal FROM unnest(string_to_array(" & AsText(A(0)) & ", " & AsText(A(1)) & ")) WITH ORDINALITY AS t(v, o)) AS " &
+                    Quote(If(G.Alias Is Nothing, "string_split", G.Alias.Value))
             Case TypeOf Node Is DeleteSpecification
                 Return DeleteSql(CType(Node, DeleteSpecification))
         End Select
@@ -347,6 +353,7 @@ Public Class PgTranslator
             Case "replace" : Return "replace(" & AsText(Emit(P(0))) & ", " & AsText(Emit(P(1))) & ", " & AsText(Emit(P(2))) & ")"
             Case "upper", "lower", "ltrim", "rtrim" : Return F.FunctionName.Value.ToLowerInvariant() & "(" & AsText(Emit(P(0))) & ")"
             Case "newid" : Return " gen_random_uuid() "
+            Case "datefromparts" : Return "CAST(make_date(" & Emit(P(0)) & ", " & Emit(P(1)) & ", " & Emit(P(2)) & ") AS timestamp(3))"
             Case "ceiling" : Return "ceil(" & Emit(P(0)) & ")"
             Case "isnumeric" : Return "tsql_isnumeric(" & AsText(Emit(P(0))) & ")"
             Case "str" : Return "ltrim(" & AsText(Emit(P(0))) & ")"
