@@ -161,7 +161,7 @@ Partial Public Class JSON
                             Dim strTemplate As String = ""
                             Dim EmailFrom As String = ""
 
-                            strTemplate = ZenmeRiaMain.modMain.GetFileTextAndProcessTokens("iBiz\EventSignupSubject.txt", New String() {}, New String() {}, "", "", "")
+                            strTemplate = BizCubeMain.modMain.GetFileTextAndProcessTokens("iBiz\EventSignupSubject.txt", New String() {}, New String() {}, "", "", "")
                             EmailFrom = iContact.iContact.GetDefaultEmailSettings().DefaultFromAddress
                             If Len(Trim(iContact.iContact.GetDefaultEmailSettings().DefaultFromName)) > 0 Then
                                 EmailFrom &= "|" & iContact.iContact.GetDefaultEmailSettings().DefaultFromName
