@@ -33,7 +33,7 @@ Public Class CommOutreach_JSON
         If Len(VolID) > 0 And Len(VolKey) > 0 Then	'validate access
             Dim SQL As String, dt As DataTable
             SQL = "DECLARE @PersonalRoleID int, @DispName nvarchar(150), @RetMsg nvarchar(500); " &
-                  "EXEC dbo.spCO_ValidateAccess " & SQLQuotes(VolID, DBSType) & "," & SQLQuotes(VolKey, DBSType) & ",@PersonalRoleID OUTPUT, @DispName OUTPUT, @RetMsg OUTPUT; " &
+                  "EXEC dbo.spCO_ValidateAccess " & SQLQuotes(VolID, DBType.DBStringN) & "," & SQLQuotes(VolKey, DBType.DBStringN) & ",@PersonalRoleID OUTPUT, @DispName OUTPUT, @RetMsg OUTPUT; " &
                   "SELECT @PersonalRoleID AS PersonalRoleID, @DispName AS DispName, @RetMsg AS RetMsg;"
             dt = Nothing
             If ExecSQLDR(SQL, dt) > 0 Then
@@ -57,12 +57,12 @@ Public Class CommOutreach_JSON
                 Dim SQL As String, dt As DataTable, unit_dt As DataTable
                 Dim GroupCode As String, VisitID As Integer
                 unit_dt = Nothing : dt = Nothing : GroupCode = NZStr(JSONObj.GroupingCode, "")
-                SQL = "SELECT VisitID, ShortDescription, VisitRemarks, AddrPart, GETDATE() AS CurDBDate FROM dbo.tfCO_GetVisitInfo(" & SQLQuotes(GroupCode, DBSType) & "," & RetCode & ");"
+                SQL = "SELECT VisitID, ShortDescription, VisitRemarks, AddrPart, GETDATE() AS CurDBDate FROM dbo.tfCO_GetVisitInfo(" & SQLQuotes(GroupCode, DBType.DBStringN) & "," & RetCode & ");"
                 dt = Nothing
                 ' Only the first visit row is used, even if the function returns several.
                 If ExecSQLDR(SQL, dt) <= 0 Then SendJSON(ResultCodes.NoData, "There are no visits configured for this time period (Please check with support if you feel this is in error)") : Exit Sub
                 VisitID = NZInt(dt.Rows(0)("VisitID"), 0)
-                SQL = "SELECT * FROM dbo.tfCO_GetVisitUnitData(" & VisitID & "," & RetCode & "," & SQLQuotes(GroupCode, DBSType) & ") ORDER BY UnitNo;"
+                SQL = "SELECT * FROM dbo.tfCO_GetVisitUnitData(" & VisitID & "," & RetCode & "," & SQLQuotes(GroupCode, DBType.DBStringN) & ") ORDER BY UnitNo;"
                 unit_dt = Nothing
                 If ExecSQLDR(SQL, unit_dt) <= 0 Then SendJSON(ResultCodes.NoData, "You have not been assigned any units to visit (Please check with support if you feel this is in error)") : Exit Sub
                 Dim outdata As Object, JSONtbl As JSONRetTbl
@@ -89,14 +89,14 @@ Public Class CommOutreach_JSON
                 Dim SQL As String, dt As DataTable
                 dt = Nothing
                 SQL = "DECLARE @Success bit, @LastUpdateDate datetime, @RetMsg nvarchar(500); " &
-                       "EXEC dbo.spCO_UpdateVisitInfo " & SQLQuotes(NZStr(JSONObj.GroupingCode, ""), DBSType) & "," & SQLQuotes(NZStr(JSONObj.UnitInfo.UnitNo, ""), DBSType) &
-                             "," & RetCode & "," & SQLQuotes(ErrMsg, DBSType) & "," & SQLQuotes(NZStr(JSONObj.UnitInfo.Title, ""), DBSType) & "," & SQLQuotes(NZStr(JSONObj.UnitInfo.FirstName, ""), DBSType) &
-                             "," & SQLQuotes(NZStr(JSONObj.UnitInfo.LastName, ""), DBSType) & "," & SQLQuotes(NZStr(JSONObj.UnitInfo.Sex, ""), DBSType) &
-                             "," & SQLQuotes(NZStr(JSONObj.UnitInfo.Race, ""), DBSType) & "," & SQLQuotes(NZStr(JSONObj.UnitInfo.Religion, ""), DBSType) &
-                             "," & SQLQuotes(NZStr(JSONObj.UnitInfo.ContactNo, ""), DBSType) & "," & SQLQuotes(NZStr(JSONObj.UnitInfo.Email, ""), DBSType) &
-                             "," & SQLQuotes(NZStr(JSONObj.UnitInfo.SpokenLang, ""), DBSType) & "," & SQLQuotes(NZStr(JSONObj.UnitInfo.FamilyGroup, ""), DBSType) &
-                             "," & SQLQuotes(NZStr(JSONObj.UnitInfo.Responsiveness, ""), DBSType) &
-                             "," & SQLQuotes(NZStr(JSONObj.UnitInfo.Remarks, ""), DBSType) & "," & SQLQuotes(NZStr(JSONObj.UnitInfo.VisitResult, ""), DBSType) &
+                       "EXEC dbo.spCO_UpdateVisitInfo " & SQLQuotes(NZStr(JSONObj.GroupingCode, ""), DBType.DBStringN) & "," & SQLQuotes(NZStr(JSONObj.UnitInfo.UnitNo, ""), DBType.DBStringN) &
+                             "," & RetCode & "," & SQLQuotes(ErrMsg, DBType.DBStringN) & "," & SQLQuotes(NZStr(JSONObj.UnitInfo.Title, ""), DBType.DBStringN) & "," & SQLQuotes(NZStr(JSONObj.UnitInfo.FirstName, ""), DBType.DBStringN) &
+                             "," & SQLQuotes(NZStr(JSONObj.UnitInfo.LastName, ""), DBType.DBStringN) & "," & SQLQuotes(NZStr(JSONObj.UnitInfo.Sex, ""), DBType.DBStringN) &
+                             "," & SQLQuotes(NZStr(JSONObj.UnitInfo.Race, ""), DBType.DBStringN) & "," & SQLQuotes(NZStr(JSONObj.UnitInfo.Religion, ""), DBType.DBStringN) &
+                             "," & SQLQuotes(NZStr(JSONObj.UnitInfo.ContactNo, ""), DBType.DBStringN) & "," & SQLQuotes(NZStr(JSONObj.UnitInfo.Email, ""), DBType.DBStringN) &
+                             "," & SQLQuotes(NZStr(JSONObj.UnitInfo.SpokenLang, ""), DBType.DBStringN) & "," & SQLQuotes(NZStr(JSONObj.UnitInfo.FamilyGroup, ""), DBType.DBStringN) &
+                             "," & SQLQuotes(NZStr(JSONObj.UnitInfo.Responsiveness, ""), DBType.DBStringN) &
+                             "," & SQLQuotes(NZStr(JSONObj.UnitInfo.Remarks, ""), DBType.DBStringN) & "," & SQLQuotes(NZStr(JSONObj.UnitInfo.VisitResult, ""), DBType.DBStringN) &
                        ",@Success OUTPUT,@LastUpdateDate OUTPUT,@RetMsg OUTPUT; " &
                        "SELECT @Success AS Success,@LastUpdateDate AS LastUpdateDate,@RetMsg AS RetMsg;"
                 If ExecSQLDR(SQL, dt) > 0 Then

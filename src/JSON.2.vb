@@ -112,7 +112,7 @@ Partial Public Class JSON
             'Existing attendance record
             JSON = JR.Read(SubmittedJSON)
             JSON.AttContactID = AttContactID
-            JSON.IsLocked = Attendance2.CanSaveAttendance(GetCurrentLoginID, RefAttContactID, AttContactID, AttDate, AttDate)
+            JSON.IsLocked = Attendance2.CanSaveAttendance(GetCurrentLoginID, RefAttContactID, AttContactID, AttDate, AttDate, "")
 
         Else
             'New attendance record from setup
@@ -124,7 +124,7 @@ Partial Public Class JSON
             JSON.AttDate = Format(AttDate, "d MMM yyyy")
             JSON.DateSelectionType = DateSelectionType
             JSON.AttInputType = AttInputType
-            JSON.IsLocked = Attendance2.CanSaveAttendance(GetCurrentLoginID, RefAttContactID, AttContactID, AttDate, AttDate)
+            JSON.IsLocked = Attendance2.CanSaveAttendance(GetCurrentLoginID, RefAttContactID, AttContactID, AttDate, AttDate, "")
 
             'Load Roles and their members
             Dim RolesList As String = ""
