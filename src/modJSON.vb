@@ -106,10 +106,9 @@ Public Module modJSON
 
     ''' <summary>The fields of a raw text/plain body (IE's cross-domain requests), such as "data".</summary>
     Public Function GetPOSTParams_IECrossDomain_BugFix(ByVal Request As HttpRequest) As NameValueCollection
-        Using Reader As New IO.StreamReader(Request.InputStream, Request.ContentEncoding)
-            Request.InputStream.Position = 0
-            Return HttpUtility.ParseQueryString(Reader.ReadToEnd())
-        End Using
+        Dim Body As IO.Stream = Request.InputStream
+        If Body.CanSeek Then Body.Position = 0
+        Return HttpUtility.ParseQueryString(New IO.StreamReader(Body, Request.ContentEncoding).ReadToEnd())
     End Function
 
     ''' <summary>
@@ -130,7 +129,7 @@ Public Module modJSON
         Dim Data As String = If(context.Request.Form("data"), GetPOSTParams_IECrossDomain_BugFix(context.Request)("data"))
         Try
             JSONData = New JsonFx.Json.JsonReader().Read(Data)
-        Catch ex As ArgumentException
+        Catch ex As Exception When TypeOf ex Is ArgumentException OrElse TypeOf ex Is InvalidOperationException
             SendJSON(ResultCodes.BadParams, "The data sent is not valid JSON.")
             Return False
         End Try

@@ -1,0 +1,1 @@
+<%@ WebHandler Language="VB" CodeBehind="AssimilationListingHandler.vb" Class="iEventAttendance.AssimilationListingHandler" %>

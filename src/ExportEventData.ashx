@@ -1,0 +1,1 @@
+<%@ WebHandler Language="VB" CodeBehind="ExportEventData.ashx.vb" Class="iEventAttendance.ExportEventData" %>

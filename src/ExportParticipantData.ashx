@@ -1,0 +1,1 @@
+<%@ WebHandler Language="VB" CodeBehind="ExportParticipantData.ashx.vb" Class="iEventAttendance.ExportParticipantData" %>

@@ -1,0 +1,1 @@
+<%@ WebHandler Language="VB" CodeBehind="JSON.ashx.vb" Class="iEventAttendance.JSON" %>

@@ -1,0 +1,1 @@
+<%@ WebHandler Language="VB" CodeBehind="JSON_DK.ashx.vb" Class="iEventAttendance.JSON_DK" %>
