@@ -79,7 +79,7 @@ Public Class CourseRegCfm
                         End If
                         totpax = totpax + 1
                         TotalRegAmt = TotalRegAmt + NZDbl(row.Item("SumRegAmt"), 0)
-                        If NZStr(row.Item("FieldName"), "") = "RoomType" And NZStr(row.Item("FieldVal"), "") <> "" Then
+                        If NZStr(row.Item("FieldName"), "") = "Course" And NZStr(row.Item("FieldVal"), "") <> "" Then
                             groupHtml.Append("<table style=""width:100%;margin-bottom:20px;"">")
                             groupHtml.Append("<tr><th style=""text-align:center; width:150px;"">Full Name</th><th style=""text-align:center;"">Mobile</th><th style=""text-align:center;"">NRIC/FIN</th><th style=""text-align:center;"">Category</th><th style=""text-align:center;"">Amount</th></tr>")
                             groupHtml.Append("</thead><tbody>")
@@ -88,6 +88,7 @@ Public Class CourseRegCfm
                         End If
                     Next
                     groupHtml.Append("</tbody></table>")
+                    groupinglist.Text = groupHtml.ToString()
                 End If
             End If
 

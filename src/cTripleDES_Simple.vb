@@ -29,6 +29,7 @@ Public Class cTripleDES_Simple
         Try
             Dim B64 As String = NZStr(CipherText).Replace("-"c, "+"c).Replace("_"c, "/"c)
             Dim Cipher As Byte() = Convert.FromBase64String(B64.PadRight(B64.Length + (4 - B64.Length Mod 4) Mod 4, "="c))
+            If Cipher.Length = 0 OrElse Cipher.Length Mod 8 <> 0 Then Return ""
             Using TDES = Algorithm(Key), Decryptor = TDES.CreateDecryptor()
                 Dim Plain As String = Encoding.UTF8.GetString(Decryptor.TransformFinalBlock(Cipher, 0, Cipher.Length))
                 Dim Bar As Integer = Plain.IndexOf("|"c)

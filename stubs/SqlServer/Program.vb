@@ -31,6 +31,14 @@ CREATE OPERATOR public.= (LEFTARG = boolean, RIGHTARG = integer, FUNCTION = publ
 CREATE OPERATOR public.= (LEFTARG = integer, RIGHTARG = boolean, FUNCTION = public.tsql_booleq);
 CREATE OPERATOR public.<> (LEFTARG = boolean, RIGHTARG = integer, FUNCTION = public.tsql_boolne);
 CREATE OPERATOR public.<> (LEFTARG = integer, RIGHTARG = boolean, FUNCTION = public.tsql_boolne);
+CREATE FUNCTION public.tsql_texteqint(text, integer) RETURNS boolean LANGUAGE sql IMMUTABLE AS 'SELECT CAST($1 AS integer) = $2';
+CREATE FUNCTION public.tsql_texteqint(integer, text) RETURNS boolean LANGUAGE sql IMMUTABLE AS 'SELECT $1 = CAST($2 AS integer)';
+CREATE FUNCTION public.tsql_textneint(text, integer) RETURNS boolean LANGUAGE sql IMMUTABLE AS 'SELECT CAST($1 AS integer) <> $2';
+CREATE FUNCTION public.tsql_textneint(integer, text) RETURNS boolean LANGUAGE sql IMMUTABLE AS 'SELECT $1 <> CAST($2 AS integer)';
+CREATE OPERATOR public.= (LEFTARG = text, RIGHTARG = integer, FUNCTION = public.tsql_texteqint);
+CREATE OPERATOR public.= (LEFTARG = integer, RIGHTARG = text, FUNCTION = public.tsql_texteqint);
+CREATE OPERATOR public.<> (LEFTARG = text, RIGHTARG = integer, FUNCTION = public.tsql_textneint);
+CREATE OPERATOR public.<> (LEFTARG = integer, RIGHTARG = text, FUNCTION = public.tsql_textneint);
 UPDATE pg_cast SET castcontext = 'a' WHERE castsource = 'integer'::regtype AND casttarget = 'boolean'::regtype;
 CREATE FUNCTION public.tsql_datediff(text, timestamp, timestamp) RETURNS integer LANGUAGE sql IMMUTABLE AS $$
 SELECT CAST(CASE $1
@@ -44,6 +52,8 @@ SELECT CAST(CASE $1
     ELSE CAST($3 AS date) - CAST($2 AS date) END AS integer) $$;
 CREATE FUNCTION public.tsql_isnumeric(text) RETURNS integer LANGUAGE sql IMMUTABLE AS
     $$ SELECT CASE WHEN $1 ~ '^\s*[-+]?([0-9]+\.?[0-9]*|\.[0-9]+)\s*$' THEN 1 ELSE 0 END $$;
+CREATE FUNCTION public.tsql_isdate(text) RETURNS integer LANGUAGE plpgsql IMMUTABLE AS $$
+BEGIN PERFORM CAST($1 AS timestamp); RETURN 1; EXCEPTION WHEN OTHERS THEN RETURN 0; END $$;
 CREATE TABLE public.tsql_meta (loaded timestamp);
 "
 

@@ -1,0 +1,10 @@
+<%@ Page Language="VB" AutoEventWireup="false" Inherits="iEventAttendance.ParticipantListing_Hope" %>
+<!DOCTYPE html>
+<html>
+<body>
+<form id="Form1" runat="server">
+<asp:Button ID="ExportCSV" runat="server" />
+<asp:Button ID="Refresh" runat="server" />
+</form>
+</body>
+</html>

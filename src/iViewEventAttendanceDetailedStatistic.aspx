@@ -1,0 +1,15 @@
+<%@ Page Language="VB" AutoEventWireup="false" Inherits="iEventAttendance.EventAttendanceDetailedStatistic" %>
+<!DOCTYPE html>
+<html>
+<icl:SkinResource ID="sr1" runat="server" />
+<body>
+<form id="form1" runat="server">
+<asp:ScriptManager ID="ScriptManager1" runat="server" />
+<telerik:RadDatePicker ID="DateFrom" runat="server" />
+<asp:RadioButtonList ID="rblOutputFormat" runat="server" />
+<asp:Button ID="btnGen" runat="server" />
+<input type="hidden" id="RID" runat="server" />
+<iframe id="rptframe" runat="server"></iframe>
+</form>
+</body>
+</html>

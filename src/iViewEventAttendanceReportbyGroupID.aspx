@@ -1,0 +1,16 @@
+<%@ Page Language="VB" AutoEventWireup="false" Inherits="iEventAttendance.EventAttendanceReportbyGroupID" %>
+<!DOCTYPE html>
+<html>
+<head id="Head1" runat="server"><title></title></head>
+<icl:SkinResource ID="sr1" runat="server" />
+<body>
+<form id="form1" runat="server">
+<asp:ScriptManager ID="ScriptManager1" runat="server" />
+<telerik:RadDatePicker ID="DateFrom" runat="server" />
+<asp:RadioButtonList ID="rblOutputFormat" runat="server" />
+<asp:Button ID="btnGen" runat="server" />
+<input type="hidden" id="RID" runat="server" />
+<iframe id="rptframe" runat="server"></iframe>
+</form>
+</body>
+</html>
