@@ -12,7 +12,7 @@ Public Class ParticipantListing_PRIBEVAN
         Dim tmpDS As DataSet = Nothing
         Dim GroupID = NZInt(Request.QueryString("GroupID"), 0)
         '-create command string
-        Dim strSQL As String = "SELECT * FROM spEvt_ParticipantListing_GrpReport " & GroupID & ", " & IGWebAppSecure.Main.GetCurrentLoginID
+        Dim strSQL As String = "EXEC spEvt_ParticipantListing_GrpReport " & GroupID & ", " & IGWebAppSecure.Main.GetCurrentLoginID
         Dim strErrMsg = ""
         ExecSQLDR(strSQL, tmpDS, 240, False, strErrMsg)
 
@@ -23,7 +23,7 @@ Public Class ParticipantListing_PRIBEVAN
         Dim tmpDS As DataSet = Nothing
         Dim GroupID = NZInt(Request.QueryString("GroupID"), 0)
         '-create command string
-        Dim strSQL As String = "SELECT * FROM spEvt_ParticipantListing_GrpReportPaid " & GroupID & ", " & IGWebAppSecure.Main.GetCurrentLoginID
+        Dim strSQL As String = "EXEC spEvt_ParticipantListing_GrpReportPaid " & GroupID & ", " & IGWebAppSecure.Main.GetCurrentLoginID
         Dim strErrMsg = ""
         ExecSQLDR(strSQL, tmpDS, 240, False, strErrMsg)
 
@@ -34,7 +34,7 @@ Public Class ParticipantListing_PRIBEVAN
         Dim tmpDS As DataSet = Nothing
         Dim GroupID = NZInt(Request.QueryString("GroupID"), 0)
         '-create command string
-        Dim strSQL As String = "SELECT * FROM spEvt_ParticipantListing_GrpReportUnpaid " & GroupID & ", " & IGWebAppSecure.Main.GetCurrentLoginID
+        Dim strSQL As String = "EXEC spEvt_ParticipantListing_GrpReportUnpaid " & GroupID & ", " & IGWebAppSecure.Main.GetCurrentLoginID
         Dim strErrMsg = ""
         ExecSQLDR(strSQL, tmpDS, 240, False, strErrMsg)
 

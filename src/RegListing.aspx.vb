@@ -19,7 +19,7 @@ Public Class RegListing
         strFilename = "RegistrationListing"
 
         '-copy to datatable using sql 
-        Dim strSQL As String = "SELECT * FROM dbo.tfEvt_GetMainRegList(" & SQLQuotes(GroupID, modData.DBType.DBStringN) & ")" _
+        Dim strSQL As String = "SELECT * FROM dbo.tfEvt_GetMainRegList(" & SQLQuotes(GroupID, modData.DBType.DBStringN) & ", N'', N'')" _
                             & " ORDER BY RegID DESC"
         Dim strErrMsg As String = ""
         ExecSQLDR(strSQL, dtData, 240, False, strErrMsg)

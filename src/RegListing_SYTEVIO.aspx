@@ -5,6 +5,9 @@
 <body>
 <form runat="server">
 
+<p>Search: <input type="text" id="listSearch" /> <button type="button" onclick="listingShow(document.getElementById('list'))">Search</button></p>
+<div id="list" data-action="GetEvtRegListing" data-row-actions="Pay,Cancel"></div>
+<script src="Scripts/Listing.js"></script>
 </form>
 </body>
 </html>

@@ -25,6 +25,24 @@ Public Class Site
         End Using
     End Function
 
+    ''' <summary>
+    ''' Opens Path and posts its form back as a browser does: every field it holds with its value,
+    ''' changed by Fields (e.g. a button's name and text, or __EVENTTARGET). Returns the response.
+    ''' </summary>
+    Public Function PostBack(ByVal Path As String, ByVal Fields As Dictionary(Of String, String), Optional ByVal Page As String = Nothing) As HttpResponseMessage
+        If Page Is Nothing Then Page = GetText(Path)
+        Dim Form As New Dictionary(Of String, String)
+        For Each M As System.Text.RegularExpressions.Match In System.Text.RegularExpressions.Regex.Matches(Page, "<input[^>]*type=""hidden""[^>]*>")
+            Dim Name = System.Text.RegularExpressions.Regex.Match(M.Value, "name=""([^""]*)""")
+            Dim Value = System.Text.RegularExpressions.Regex.Match(M.Value, "value=""([^""]*)""")
+            If Name.Success Then Form(WebUtility.HtmlDecode(Name.Groups(1).Value)) = WebUtility.HtmlDecode(Value.Groups(1).Value)
+        Next
+        For Each F In Fields
+            Form(F.Key) = F.Value
+        Next
+        Return Client.PostAsync(Path, New FormUrlEncodedContent(Form)).Result
+    End Function
+
     ''' <summary>A JSON handler's reply to Action with the posted data.</summary>
     Public Function Json(ByVal Handler As String, ByVal Action As String, Optional ByVal Data As String = Nothing) As JsonElement
         Dim Fields As New Dictionary(Of String, String)

@@ -82,7 +82,7 @@ CREATE TABLE dbo.tblEvtRegIndexMain (
     Sex nvarchar(10) NULL,
     EntityKey nvarchar(50) NULL,
     EntityKeyType nvarchar(10) NULL,
-    BirthDate datetime NULL,
+    BirthDate nvarchar(30) NULL,
     NOKName nvarchar(150) NULL,
     NOKContactNo nvarchar(50) NULL,
     RoleID int NULL,
@@ -166,7 +166,7 @@ BEGIN
         EntityKey, EntityKeyType, BirthDate, NOKName, NOKContactNo, Custom05, Custom07)
     SELECT F.RegID, F.RegIndex, F.EventGID, ISNULL(F.Category, ''), F.GivenName, F.FamilyName, LTRIM(ISNULL(F.GivenName, '') + ' ' + ISNULL(F.FamilyName, '')),
         F.Email, F.ContactNo, F.Tel, F.Gender, F.NRIC, CASE WHEN F.NRIC IS NULL THEN NULL ELSE dbo.fnCtc_CheckSGID(F.NRIC) END,
-        CASE WHEN ISDATE(F.DOB) = 1 THEN CONVERT(datetime, F.DOB) END, F.NOKName, F.NOKContactNo,
+        F.DOB, F.NOKName, F.NOKContactNo,
         CASE WHEN F.TransportTo = 'Yes' AND F.TransportFrom = 'Yes' THEN 'TransportBoth' WHEN F.TransportTo = 'Yes' THEN 'TransportTo'
             WHEN F.TransportFrom = 'Yes' THEN 'TransportFrom' END, F.PassportNo
     FROM (SELECT A.RegID, A.RegIndex, R.EventGID,

@@ -52,8 +52,9 @@ SELECT CAST(CASE $1
     ELSE CAST($3 AS date) - CAST($2 AS date) END AS integer) $$;
 CREATE FUNCTION public.tsql_isnumeric(text) RETURNS integer LANGUAGE sql IMMUTABLE AS
     $$ SELECT CASE WHEN $1 ~ '^\s*[-+]?([0-9]+\.?[0-9]*|\.[0-9]+)\s*$' THEN 1 ELSE 0 END $$;
-CREATE FUNCTION public.tsql_isdate(text) RETURNS integer LANGUAGE plpgsql IMMUTABLE AS $$
-BEGIN PERFORM CAST($1 AS timestamp); RETURN 1; EXCEPTION WHEN OTHERS THEN RETURN 0; END $$;
+CREATE FUNCTION public.tsql_dt(text) RETURNS timestamp(3) LANGUAGE sql IMMUTABLE AS
+    $$ SELECT CASE WHEN btrim($1) = '' THEN TIMESTAMP '1900-01-01' ELSE CAST($1 AS timestamp(3)) END $$;
+CREATE FUNCTION public.tsql_dt(timestamp) RETURNS timestamp(3) LANGUAGE sql IMMUTABLE AS 'SELECT CAST($1 AS timestamp(3))';
 CREATE TABLE public.tsql_meta (loaded timestamp);
 "
 

@@ -154,8 +154,9 @@ Public Class PgTranslator
         Return "CAST((" & Sql & ") AS text)"
     End Function
 
+    ''' <summary>A date and time, '' counting as 1 Jan 1900 as on SQL Server.</summary>
     Private Function AsTimestamp(ByVal Sql As String) As String
-        Return "CAST((" & Sql & ") AS timestamp(3))"
+        Return "tsql_dt(" & Sql & ")"
     End Function
 
     Private Shared Function DatePart(ByVal Text As String) As String
@@ -356,7 +357,6 @@ Public Class PgTranslator
             Case "datefromparts" : Return "CAST(make_date(" & Emit(P(0)) & ", " & Emit(P(1)) & ", " & Emit(P(2)) & ") AS timestamp(3))"
             Case "ceiling" : Return "ceil(" & Emit(P(0)) & ")"
             Case "isnumeric" : Return "tsql_isnumeric(" & AsText(Emit(P(0))) & ")"
-            Case "isdate" : Return "tsql_isdate(" & AsText(Emit(P(0))) & ")"
             Case "str" : Return "ltrim(" & AsText(Emit(P(0))) & ")"
             Case "error_message" : Return " " & Param("@@error_message") & " "
             Case "error_number" : Return " " & Param("@@error") & " "
