@@ -18,7 +18,7 @@ Partial Class EventDetails
         ' GroupID is 0 when absent or non-numeric, and it is concatenated into both filters below.
         GroupID = NZInt(Request.QueryString("GroupID"), 0)
         If (Not Page.IsPostBack) Then
-            Tbl = PG_GetSelectDataTable(Me.Controls, "", "tblCtcRegDetails", "CourseGroupID=" & GroupID, "")
+            Tbl = PG_GetSelectDataTable(Me.Controls, "", "tblCtcRegDetails", "EventGID=" & GroupID, "")
             If (Not Tbl Is Nothing) AndAlso (Tbl.Rows.Count > 0) Then
                 Page.DataBind()
                 PG_TryAssignListItems(Me.Controls)

@@ -41,7 +41,7 @@ ErrHandler:
         End If
 
         'Insert data from text fields into table
-        Dim SQL As String = modData.PG_GetInsertSQL(Me.Controls, "", "tblCtcRegistration", "[EventID]", modData.SQLQuotes(roleid, modData.DBType.DBStringN)) & "; SELECT SCOPE_IDENTITY();"
+        Dim SQL As String = modData.PG_GetInsertSQL(Me.Controls, "", "tblCtcRegistration", "EventGID", modData.SQLQuotes(roleid, modData.DBType.DBStringN)) & "; SELECT SCOPE_IDENTITY();"
         ModuleLog("EventSignup.aspx Err saving SQL: " & SQL, modLogging.SeverityLvl.DebugInfo, False, False)
         If Len(SQL) > 0 Then
             ' SCOPE_IDENTITY gives the new row's key. Null becomes 0, which later shows the error
@@ -50,7 +50,7 @@ ErrHandler:
             Dim dtextra As DataTable = Nothing
             ' This runs even when the insert returned no key. Its output row supplies the
             ' recipient role and the event title.
-            SQL = "DECLARE @SuccessBit Bit, @Result NVARCHAR(MAX), @RoleID INT, @EventTitle NVARCHAR(MAX);EXEC spEvent_Signup 1,@SuccessBit OUTPUT,@Result OUTPUT,@RoleID OUTPUT,@EventTitle OUTPUT;SELECT @SuccessBit AS SuccessBit,@Result AS Resultmsg,@RoleID AS RoleID,@EventTitle AS EventTitle;"
+            SQL = "DECLARE @SuccessBit Bit, @Result NVARCHAR(MAX), @RoleID INT, @EventTitle NVARCHAR(MAX);EXEC spEvent_Signup " & PrimKey & ",@SuccessBit OUTPUT,@Result OUTPUT,@RoleID OUTPUT,@EventTitle OUTPUT;SELECT @SuccessBit AS SuccessBit,@Result AS Resultmsg,@RoleID AS RoleID,@EventTitle AS EventTitle;"
 
             ExecSQLDR(SQL, dtextra, 240, False, "")
             ' A zero success flag sends no e-mail, and the alert below depends only on PrimKey.

@@ -262,6 +262,7 @@ Partial Public Class JSON
                     modJSON.SendJSON(modJSON.ResultCodes.NoAccess_RegistrationClosed, "Registration already closed - Thank You.")
                     Exit Sub
                 End If
+                modJSON.SendJSON(modJSON.ResultCodes.Success, "", RegistrationID)
 
             Case "GetDetailByID"
 
@@ -695,6 +696,7 @@ Partial Public Class JSON
                 SQL_1 = String.Empty
                 If CurRegID <= 0 Then
                     ResultMsg = "You must be logged in to update"
+                    modJSON.SendJSON(modJSON.ResultCodes.NoAccess_NoLogin, ResultMsg)
                     Exit Sub
                 Else
                     If Len(oJSON.MaxSize) = 0 Then
@@ -720,7 +722,7 @@ Partial Public Class JSON
                     If CheckCnt <= 0 Then
 
                         SQL_1 = "INSERT INTO tblCtcRegFees (EventGID,RoleName,SubRoleName,Target,CreatedBy,CreatedDate)" &
-                                " SELECT D.EventGID,GR.RoleName,''," &
+                                " SELECT GR.GroupID,GR.RoleName,''," &
                                  "'{Guest}'," & modData.SQLQuotes(CurRegID, modData.DBType.DBNumeric) & ",GETDATE()" &
                                 " FROM tblCtcGroupRoles GR" &
                                 " LEFT JOIN tblCtcRegDetails D ON D.EventGID=GR.GroupID" &

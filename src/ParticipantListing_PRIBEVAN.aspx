@@ -8,6 +8,7 @@
 <asp:Button ID="UPaidGroupingReport" runat="server" Text="Unpaid grouping report" />
 <p>Search: <input type="text" id="listSearch" /> <button type="button" onclick="listingShow(document.getElementById('list'))">Search</button></p>
 <div id="list" data-action="GetParticipantListing" data-row-actions="Edit"></div>
+<script src="Scripts/Json.js"></script>
 <script src="Scripts/Listing.js"></script>
 </form>
 </body>

@@ -64,6 +64,8 @@ Public Class RegistrationTests
         Assert.Contains("Ann Lee", Page)
         Assert.Contains("Lee Ben", Page)
         Assert.Contains("130.00", Page)
+        Dim RegID As Integer = CInt(Db.Scalar("SELECT MAX(RegID) FROM tblEvtRegistration WHERE EventGID=@p0", Evt.EventGID))
+        Assert.Equal(2, Site.Json("JSON.ashx", "GetDetailByID", "{""RID"":" & RegID & "}").GetProperty("Data").GetProperty("Tbl").GetProperty("Rows").GetArrayLength())
     End Sub
 
     <Fact>

@@ -1,19 +1,11 @@
 // The registration and participant lists of the listing pages: the rows of a JSON.ashx listing
 // action for the page's event (?GroupID=), with the payment, cancel and edit actions the page offers.
-function listingPost(action, data, done) {
-    var req = new XMLHttpRequest();
-    req.open('POST', 'JSON.ashx?Action=' + action);
-    req.setRequestHeader('Content-Type', 'application/x-www-form-urlencoded');
-    req.onload = function () { done(JSON.parse(req.responseText)); };
-    req.send('data=' + encodeURIComponent(JSON.stringify(data)));
-}
-
 function listingShow(box) {
     var egid = new URLSearchParams(location.search).get('GroupID') || '';
     var data = { EGID: egid, Status: '', PayStats: '' };
     var search = document.getElementById('listSearch');
     if (search && search.value) data.SearchTxt = search.value;
-    listingPost(box.getAttribute('data-action'), data, function (reply) {
+    jsonPost(box.getAttribute('data-action'), data, function (reply) {
         var tbl = reply.Data && reply.Data.Tbl;
         if (reply.ResultCode !== 0 || !tbl) { box.textContent = reply.ResultMsg; return; }
         var actions = (box.getAttribute('data-row-actions') || '').split(',').filter(Boolean);
@@ -34,13 +26,13 @@ function listingAct(box, act, tbl, row) {
     var after = function (reply) { alert(reply.ResultMsg || 'Done'); listingShow(box); };
     if (act === 'Pay') {
         var amount = prompt('Amount received for invoice ' + col('InvoiceRecID'), col('BalanceDue'));
-        if (amount) listingPost('UpdateRegPayment', { InvoiceRecID: col('InvoiceRecID'), Amount: amount, PayType: 'Cash', Title: 'Registration ' + col('RegID'), Bank: '', ChequeNo: '', ReceiptNo: '' }, after);
+        if (amount) jsonPost('UpdateRegPayment', { InvoiceRecID: col('InvoiceRecID'), Amount: amount, PayType: 'Cash', Title: 'Registration ' + col('RegID'), Bank: '', ChequeNo: '', ReceiptNo: '' }, after);
     } else if (act === 'Cancel') {
         var reason = prompt('Reason for cancelling registration ' + col('RegID'));
-        if (reason) listingPost('CancelRegistration', { InvoiceID: col('InvoiceRecID'), Reason: reason }, after);
+        if (reason) jsonPost('CancelRegistration', { InvoiceID: col('InvoiceRecID'), Reason: reason }, after);
     } else if (act === 'Edit') {
         var given = prompt('Given name', ''), family = prompt('Family name', '');
-        if (given !== null && family !== null) listingPost('UpdateParticipant', { RegID: col('RegID'), RegIndex: col('RegIndex'),
+        if (given !== null && family !== null) jsonPost('UpdateParticipant', { RegID: col('RegID'), RegIndex: col('RegIndex'),
             EditData: [{ FieldName: 'GivenName', FieldVal: given }, { FieldName: 'FamilyName', FieldVal: family }] }, after);
     }
 }

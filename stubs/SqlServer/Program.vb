@@ -55,6 +55,8 @@ CREATE FUNCTION public.tsql_isnumeric(text) RETURNS integer LANGUAGE sql IMMUTAB
 CREATE FUNCTION public.tsql_dt(text) RETURNS timestamp(3) LANGUAGE sql IMMUTABLE AS
     $$ SELECT CASE WHEN btrim($1) = '' THEN TIMESTAMP '1900-01-01' ELSE CAST($1 AS timestamp(3)) END $$;
 CREATE FUNCTION public.tsql_dt(timestamp) RETURNS timestamp(3) LANGUAGE sql IMMUTABLE AS 'SELECT CAST($1 AS timestamp(3))';
+CREATE FUNCTION public.tsql_isdate(text) RETURNS integer LANGUAGE plpgsql IMMUTABLE AS $$
+BEGIN PERFORM CAST($1 AS timestamp); RETURN 1; EXCEPTION WHEN OTHERS THEN RETURN 0; END $$;
 CREATE TABLE public.tsql_meta (loaded timestamp);
 "
 

@@ -357,6 +357,7 @@ Public Class PgTranslator
             Case "datefromparts" : Return "CAST(make_date(" & Emit(P(0)) & ", " & Emit(P(1)) & ", " & Emit(P(2)) & ") AS timestamp(3))"
             Case "ceiling" : Return "ceil(" & Emit(P(0)) & ")"
             Case "isnumeric" : Return "tsql_isnumeric(" & AsText(Emit(P(0))) & ")"
+            Case "isdate" : Return "tsql_isdate(" & AsText(Emit(P(0))) & ")"
             Case "str" : Return "ltrim(" & AsText(Emit(P(0))) & ")"
             Case "error_message" : Return " " & Param("@@error_message") & " "
             Case "error_number" : Return " " & Param("@@error") & " "

@@ -1,0 +1,14 @@
+// Posts data to a JSON.ashx action (or another handler) and hands its reply to done.
+function jsonPost(action, data, done, handler) {
+    var req = new XMLHttpRequest();
+    req.open('POST', (handler || 'JSON.ashx') + '?Action=' + action);
+    req.setRequestHeader('Content-Type', 'application/x-www-form-urlencoded');
+    req.onload = function () { done(JSON.parse(req.responseText)); };
+    req.send('data=' + encodeURIComponent(JSON.stringify(data)));
+}
+
+// Shows a reply's table (Cols and Rows) in box.
+function jsonTable(box, tbl) {
+    box.innerHTML = '<table border="1"><tr>' + tbl.Cols.map(function (c) { return '<th>' + c + '</th>'; }).join('') + '</tr>' +
+        tbl.Rows.map(function (row) { return '<tr>' + row.map(function (v) { return '<td>' + (v === null ? '' : String(v).replace(/</g, '&lt;')) + '</td>'; }).join('') + '</tr>'; }).join('') + '</table>';
+}
