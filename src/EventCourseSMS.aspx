@@ -1,24 +1,22 @@
 <%@ Page Language="VB" AutoEventWireup="false" Inherits="iEventAttendance.EventCourseSMS" %>
 <!DOCTYPE html>
 <html>
+<head><title>SMS to the group</title></head>
 <body>
-<form id="EventCourseSMSForm" runat="server">
+<form id="EventCourseSMSForm" runat="server" onsubmit="var s = document.getElementById('txtSubject'); s.value = encodeURIComponent(s.value);">
 <asp:ScriptManager ID="ScriptManager1" runat="server" />
 <telerik:RadFormDecorator ID="RadFormDecorator1" runat="server" />
 <asp:ValidationSummary ID="vsThisPage" runat="server" />
-<asp:Label ID="lblError" runat="server" />
-<asp:Label ID="lblSL" runat="server" />
+<asp:Label ID="lblError" runat="server" ForeColor="Red" />
 <asp:Label ID="lblInfo" runat="server" />
-<asp:CheckBoxList ID="ChkRecipient" runat="server" />
-<asp:RequiredFieldValidator ID="rfSubject" runat="server" ControlToValidate="TODO" ErrorMessage="TODO" />
-<asp:TextBox ID="txtSubject" runat="server" />
-<td id="tdMsg" runat="server"></td>
-<asp:LinkButton ID="lbnPreview" runat="server" />
-<td id="tdMsgDetails" runat="server"></td>
-<asp:TextBox ID="txtmsg" runat="server" />
-<asp:TextBox ID="txtTestSend" runat="server" />
-<icl:SingleClickConfirmationButton ID="btnTestSend" runat="server" />
-<icl:SingleClickConfirmationButton ID="btnSend" runat="server" />
+<table>
+<tr><td>To</td><td><asp:CheckBoxList ID="ChkRecipient" runat="server" AutoPostBack="true" /> (<asp:Label ID="lblSL" runat="server" /> recipients)</td></tr>
+<tr><td>Subject</td><td><asp:TextBox ID="txtSubject" runat="server" /><asp:RequiredFieldValidator ID="rfSubject" runat="server" ControlToValidate="txtSubject" ErrorMessage="Subject is required" /></td></tr>
+<tr><td id="tdMsg" runat="server">Message <asp:LinkButton ID="lbnPreview" runat="server" Text="Preview" OnClientClick="alert(document.getElementById('txtmsg').value); return false;" /></td>
+<td id="tdMsgDetails" runat="server"><asp:TextBox ID="txtmsg" runat="server" TextMode="MultiLine" MaxLength="160" /></td></tr>
+</table>
+<p>Test to <asp:TextBox ID="txtTestSend" runat="server" /> <icl:SingleClickConfirmationButton ID="btnTestSend" runat="server" Text="Send test" CausesValidation="false" /></p>
+<icl:SingleClickConfirmationButton ID="btnSend" runat="server" Text="Send to all" />
 <asp:Literal ID="litPKey" runat="server" />
 </form>
 </body>

@@ -115,5 +115,5 @@ Partial Public Class OverallAttendanceReport
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents fmPrintPDF As Global.System.Web.UI.HtmlControls.HtmlIframe
+    Protected WithEvents fmPrintPDF As Global.System.Web.UI.HtmlControls.HtmlGenericControl
 End Class

@@ -112,7 +112,8 @@ Public Class Interpreter
             Case "datetime", "datetime2", "date" : Return "timestamp(3)"
             Case "varbinary" : Return "bytea"
         End Select
-        Return "citext"
+        ' Text parameters go to PostgreSQL untyped, so that it converts them as SQL Server would.
+        Return "unknown"
     End Function
 
     ''' <summary>Variables hold integers for every integer type narrower than bigint.</summary>
@@ -127,7 +128,11 @@ Public Class Interpreter
     End Function
 
     Public Function VarPgType(ByVal Name As String) As String
-        Return GetVar(Name, Current).PgType
+        Return CastTarget(GetVar(Name, Current).PgType)
+    End Function
+
+    Private Shared Function CastTarget(ByVal PgType As String) As String
+        Return If(PgType = "unknown", "citext", PgType)
     End Function
 
     Public Shared Function Coerce(ByVal Value As Object, ByVal PgType As String) As Object
@@ -168,6 +173,7 @@ Public Class Interpreter
             Case "time" : Return NpgsqlDbType.Time
             Case "uuid" : Return NpgsqlDbType.Uuid
             Case "bytea" : Return NpgsqlDbType.Bytea
+            Case "unknown" : Return NpgsqlDbType.Unknown
         End Select
         Return NpgsqlDbType.Citext
     End Function
@@ -277,7 +283,7 @@ Public Class Interpreter
                 Dim V As Variable = GetVar(SV.Variable.Name, S)
                 Dim T As New PgTranslator(SV.ScriptTokenStream, Me)
                 Dim Value As String = PgTranslator.Compound(T.Param(SV.Variable.Name), SV.AssignmentKind, T.Translate(SV.Expression))
-                V.Value = Coerce(Scalar("SELECT CAST((" & Value & ") AS " & V.PgType & ")", T.Vars, S), V.PgType)
+                V.Value = Coerce(Scalar("SELECT CAST((" & Value & ") AS " & CastTarget(V.PgType) & ")", T.Vars, S), V.PgType)
             Case TypeOf St Is PredicateSetStatement
                 Dim P = CType(St, PredicateSetStatement)
                 If (P.Options And SetOptions.NoCount) <> 0 Then S.NoCount = P.IsOn
