@@ -19,17 +19,17 @@ Public Class EventAttendanceAd_hoc
             Dim dt As DataTable = Nothing
             Dim sql As String = "SELECT DISTINCT StatType FROM vwAttendanceStatType_HOPE ORDER BY StatType"
             If modData.ExecSQLDR(sql, dt, 240, False, "") > 0 Then
-                ddlStatType.DataSource = dt
+                ddlStatType.DataSource = dt : ddlStatType.DataBind()
             End If
             dt = Nothing
             sql = "SELECT DISTINCT G.GroupName FROM tblCtcRoleGDA GDA INNER JOIN tblCtcGroups G ON GDA.GroupID=G.GroupID INNER JOIN tblCtcPersons P ON GDA.PersonID=P.PersonID WHERE P.LoginID = " & CStr(GetCurrentLoginID()) & " ORDER BY G.GroupName"
             If modData.ExecSQLDR(sql, dt, 240, False, "") > 0 Then
-                ddlGroup.DataSource = dt
+                ddlGroup.DataSource = dt : ddlGroup.DataBind()
             End If
             dt = Nothing
             sql = "SELECT DISTINCT G.GroupName FROM tblCtcRoleGDA GDA INNER JOIN tblCtcGroups G ON GDA.GroupID=G.GroupID INNER JOIN tblCtcPersons P ON GDA.PersonID=P.PersonID WHERE G.GroupType = 'Life Group' AND P.LoginID = " & CStr(GetCurrentLoginID()) & " ORDER BY G.GroupName"
             If modData.ExecSQLDR(sql, dt, 240, False, "") > 0 Then
-                ddlLifeGroup.DataSource = dt
+                ddlLifeGroup.DataSource = dt : ddlLifeGroup.DataBind()
             End If
         End If
     End Sub

@@ -5,9 +5,9 @@
 <body>
 <form id="form1" runat="server">
 <asp:ScriptManager ID="ScriptManager1" runat="server" />
-<asp:Button ID="btnGen" runat="server" />
-<input type="hidden" id="RID" runat="server" />
-<iframe id="rptframe" runat="server"></iframe>
+<asp:Button ID="btnGen" runat="server" Text="Generate report" />
+<input type="hidden" id="RID" runat="server" value="EventCourseSummaryReport" />
+<iframe id="rptframe" runat="server" style="width:100%;height:600px"></iframe>
 </form>
 </body>
 </html>

@@ -1,17 +1,17 @@
 <%@ Page Language="VB" AutoEventWireup="false" Inherits="iEventAttendance.EventAttendanceOverallReport" %>
 <!DOCTYPE html>
 <html>
-<head id="Head1" runat="server"><title></title></head>
+<head id="Head1" runat="server"><title>Report</title></head>
 <icl:SkinResource ID="sr1" runat="server" />
 <body>
 <form id="form1" runat="server">
 <telerik:RadScriptManager ID="ScriptManager1" runat="server" />
-<telerik:RadDatePicker ID="DateFrom" runat="server" />
-<telerik:RadDatePicker ID="DateTo" runat="server" />
-<asp:RadioButtonList ID="rblOutputFormat" runat="server" />
-<asp:Button ID="btnGen" runat="server" />
-<input type="hidden" id="RID" runat="server" />
-<iframe id="rptframe" runat="server"></iframe>
+From <telerik:RadDatePicker ID="DateFrom" runat="server" />
+To <telerik:RadDatePicker ID="DateTo" runat="server" />
+<asp:RadioButtonList ID="rblOutputFormat" runat="server" RepeatDirection="Horizontal"><asp:ListItem Value="PDF" Selected="True">PDF</asp:ListItem><asp:ListItem Value="HTML4">Web page</asp:ListItem></asp:RadioButtonList>
+<asp:Button ID="btnGen" runat="server" Text="Generate report" />
+<input type="hidden" id="RID" runat="server" value="iViewEventAttendanceOverAllReport" />
+<iframe id="rptframe" runat="server" style="width:100%;height:600px"></iframe>
 </form>
 </body>
 </html>

@@ -306,10 +306,15 @@ Public Class PgTranslator
                 Return PivotSql(CType(Node, PivotedTableReference))
             Case TypeOf Node Is GlobalFunctionTableReference
                 Dim G = CType(Node, GlobalFunctionTableReference)
-                If Not G.Name.Value.Equals("STRING_SPLIT", StringComparison.OrdinalIgnoreCase) Then Throw New SqlError(40000, "The SQL Server stand-in does not support " & G.Name.Value)
                 Dim A = Args(G.Parameters)
-                Return "(SELECT t.v AS value, CAST(t.o AS integer) AS ordinal FROM unnest(string_to_array(" & AsText(A(0)) & ", " & AsText(A(1)) & ")) WITH ORDINALITY AS t(v, o)) AS " &
-                    Quote(If(G.Alias Is Nothing, "string_split", G.Alias.Value))
+                Dim TableAlias As String = Quote(If(G.Alias Is Nothing, G.Name.Value, G.Alias.Value))
+                Select Case G.Name.Value.ToUpperInvariant()
+                    Case "STRING_SPLIT"
+                        Return "(SELECT t.v AS value, CAST(t.o AS integer) AS ordinal FROM unnest(string_to_array(" & AsText(A(0)) & ", " & AsText(A(1)) & ")) WITH ORDINALITY AS t(v, o)) AS " & TableAlias
+                    Case "GENERATE_SERIES"
+                        Return "(SELECT t.v AS value FROM generate_series(CAST((" & A(0) & ") AS integer), CAST((" & A(1) & ") AS integer)) AS t(v)) AS " & TableAlias
+                End Select
+                Throw New SqlError(40000, "The SQL Server stand-in does not support " & G.Name.Value)
             Case TypeOf Node Is DeleteSpecification
                 Return DeleteSql(CType(Node, DeleteSpecification))
         End Select
