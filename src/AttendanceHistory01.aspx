@@ -1,18 +1,24 @@
 <%@ Page Language="VB" AutoEventWireup="false" Inherits="iEventAttendance.AttendanceHistory01" %>
 <!DOCTYPE html>
 <html>
+<head><title>Attendance history</title></head>
 <icl:SkinResource ID="sr1" runat="server" />
 <body>
 <form id="form1" runat="server">
 <asp:ScriptManager ID="ScriptManager1" runat="server" />
 <telerik:RadFormDecorator ID="RadFormDecorator1" runat="server" />
-<asp:Panel ID="pnSearch" runat="server" />
-<telerik:RadDatePicker ID="dteFrom" runat="server" />
-<telerik:RadDatePicker ID="dteTo" runat="server" />
-<telerik:RadTextBox ID="txtEventName" runat="server" />
-<icl:SingleClickButton ID="btnSearch" runat="server" />
-<igw:RedirectLinkButton ID="rlbtnNewAttendance" runat="server" />
-<telerik:RadGrid ID="dgAttendanceHistory" runat="server" />
+<asp:Panel ID="pnSearch" runat="server">
+Event <telerik:RadTextBox ID="txtEventName" runat="server" />
+From <telerik:RadDatePicker ID="dteFrom" runat="server" />
+To <telerik:RadDatePicker ID="dteTo" runat="server" />
+<icl:SingleClickButton ID="btnSearch" runat="server" Text="Search" />
+</asp:Panel>
+<igw:RedirectLinkButton ID="rlbtnNewAttendance" runat="server" Text="New attendance" />
+<telerik:RadGrid ID="dgAttendanceHistory" runat="server" AllowPaging="true" PageSize="10"><Columns>
+<telerik:GridBoundColumn UniqueName="FromDate" HeaderText="Date" DataField="FromDate" DataFormatString="{0:d MMM yyyy HH:mm}" />
+<telerik:GridBoundColumn UniqueName="AttItem" HeaderText="Event" DataField="AttItem" />
+<telerik:GridTemplateColumn UniqueName="Actions"><ItemTemplate><igw:RedirectLinkButton ID="rlbtnView" runat="server" Text="View" /> <igw:RedirectLinkButton ID="rlbtnUpdate" runat="server" Text="Update" /> <icl:ConfirmationLinkButton ID="lbnDelete" runat="server" Text="Delete" CommandName="Delete" CommandArgument='<%# Eval("ContactID") %>' ConfirmationMessage="Delete this attendance record?" /></ItemTemplate></telerik:GridTemplateColumn>
+</Columns></telerik:RadGrid>
 </form>
 </body>
 </html>

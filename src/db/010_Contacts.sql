@@ -244,7 +244,7 @@ INSERT INTO dbo.tblCtcLookup (LookupCat, LookupKey, Description, DispOrder) VALU
     (N'EventLanguage', N'English', N'English', 1),
     (N'iAtt.NoMeeting', N'PublicHoliday', N'No meeting - public holiday', 1),
     (N'iAtt.NoMeeting', N'Combined', N'No meeting - combined with another group', 2),
-    (N'DefaultRoleName', N'Participant', N'Participant', 1);
+    (N'DefaultRoleName', N'New Friend', N'New Friend', 1);
 GO
 INSERT INTO dbo.tblCtcRelationSetUp (RelKeyAB, RelKeyBA, RelationshipLevel) VALUES
     (N'Father', N'Child', 1), (N'Mother', N'Child', 1), (N'Spouse', N'Spouse', 1), (N'Sibling', N'Sibling', 2), (N'Friend', N'Friend', 3);

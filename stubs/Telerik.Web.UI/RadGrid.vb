@@ -84,6 +84,7 @@ Namespace Telerik.Web.UI
         End Function
     End Class
 
+    <Serializable>
     Public Class GridDataKeyArray
         Inherits List(Of Hashtable)
     End Class
