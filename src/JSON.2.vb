@@ -104,6 +104,7 @@ Partial Public Class JSON
 
         ElseIf AttContactID > 0 Then
             SQL = "SELECT SubmittedJSON FROM tblAttendanceType WHERE ContactID=" & AttContactID
+            AttDate = NZDate(ExecSQLScalar("SELECT TargetDate FROM tblCtcContact WHERE ContactID=" & AttContactID), Now)
             SubmittedJSON = NZStr(ExecSQLScalar(SQL), "")
         End If
 
@@ -112,7 +113,7 @@ Partial Public Class JSON
             'Existing attendance record
             JSON = JR.Read(SubmittedJSON)
             JSON.AttContactID = AttContactID
-            JSON.IsLocked = Attendance2.CanSaveAttendance(GetCurrentLoginID, RefAttContactID, AttContactID, AttDate, AttDate, "")
+            JSON.IsLocked = Not Attendance2.CanSaveAttendance(GetCurrentLoginID, RefAttContactID, AttContactID, AttDate, AttDate, "")
 
         Else
             'New attendance record from setup
@@ -124,7 +125,7 @@ Partial Public Class JSON
             JSON.AttDate = Format(AttDate, "d MMM yyyy")
             JSON.DateSelectionType = DateSelectionType
             JSON.AttInputType = AttInputType
-            JSON.IsLocked = Attendance2.CanSaveAttendance(GetCurrentLoginID, RefAttContactID, AttContactID, AttDate, AttDate, "")
+            JSON.IsLocked = Not Attendance2.CanSaveAttendance(GetCurrentLoginID, RefAttContactID, AttContactID, AttDate, AttDate, "")
 
             'Load Roles and their members
             Dim RolesList As String = ""

@@ -44,12 +44,8 @@ Partial Public Class JSON
 
         ' Removes only the person's role tags tied to this group's roles.
         Dim intUpdated As Integer = ExecSQLNonQuery(strSQL)
-        If intUpdated > 0 Then
-            SendJSON(ResultCodes.Success, "", 1)
-        Else
+        If intUpdated <= 0 Then
             ModuleLog("Error in deleting person. The strSQL is " & strSQL, SeverityLvl.ErrorNotifyUrgent, False)
-            ' "2" is converted to a number here, so the code sent is 10002.
-            SendJSON(10000 + "2", "", 2)
         End If
     End Sub
 

@@ -153,3 +153,91 @@ INSERT INTO dbo.tblCtcContact (Subject, TargetDate, EndDate, Category, Misc, Cre
     (N'Cell Group Meeting', '6 Jan 2020 19:30', '6 Jan 2020 21:30', N'AttendanceSubject', NULL, GETDATE()),
     (N'Sunday Service', '5 Jan 2020 10:00', '5 Jan 2020 12:00', N'AttendanceSubject', NULL, GETDATE());
 GO
+-- Attendance v3: an attendance type is a reference contact (its Subject the type's name, its
+-- times the default meeting times) with a set-up row whose ConfigJSON lists the sheet's role
+-- groups: {"RoleGroup":[{"Roles":["Member",...],"AttItems":[{"Name":"LG*"},...]},...]}.
+CREATE TABLE dbo.tblAttSetupMain (
+    RefAttContactID int NOT NULL PRIMARY KEY,
+    DateSelectionType nvarchar(20) NULL,
+    AttInputType nvarchar(20) NULL,
+    AttType nvarchar(50) NULL,
+    LockAfterSubmitDays int NULL,
+    MaxDaysBackdate int NULL,
+    ConfigJSON nvarchar(max) NULL,
+    ForGroupType nvarchar(100) NULL,
+    ActiveDateFrom datetime NULL,
+    ActiveDateTo datetime NULL,
+    DisplayOrder int NOT NULL DEFAULT 0
+);
+GO
+CREATE VIEW dbo.vwAttMaster AS
+SELECT ASM.RefAttContactID, C.Subject AS AttItem, C.TargetDate AS StartDate, C.EndDate, ASM.DateSelectionType, ASM.AttInputType,
+    ASM.AttType, ASM.MaxDaysBackdate, ASM.LockAfterSubmitDays, ASM.ForGroupType, ASM.ActiveDateFrom, ASM.ActiveDateTo, ASM.DisplayOrder
+FROM dbo.tblAttSetupMain ASM INNER JOIN dbo.tblCtcContact C ON ASM.RefAttContactID = C.ContactID;
+GO
+CREATE VIEW dbo.vwAttendanceHistoryList01 AS
+SELECT ATT.ContactID, M.Subject AS AttItem, ATT.TargetDate AS FromDate, AT.GroupID
+FROM dbo.tblAttendanceType AT INNER JOIN dbo.tblCtcContact ATT ON AT.ContactID = ATT.ContactID
+    INNER JOIN dbo.tblAttSetupMain ASM ON AT.RefContactID = ASM.RefAttContactID
+    INNER JOIN dbo.tblCtcContact M ON ASM.RefAttContactID = M.ContactID;
+GO
+-- The counts of each saved v3 sheet, one row per event; deleted rows move to the _Del table.
+CREATE TABLE dbo.tblCtcAttendanceReportSummary (
+    ContactID int NOT NULL PRIMARY KEY, AttendanceDate datetime NULL, GroupID int NULL, GroupName nvarchar(200) NULL,
+    GroupType nvarchar(100) NULL, LeaderName nvarchar(1000) NULL, TotalMembers int NULL, TotalAsscMembers int NULL,
+    WSTotal int NULL, WSMember int NULL, WSFVI int NULL, WSVI int NULL, WSVC int NULL, WSNB int NULL, WSAM int NULL,
+    LGTotal int NULL, LGMember int NULL, LGFVI int NULL, LGVI int NULL, LGVC int NULL, LGNB int NULL, LGAM int NULL,
+    ConvertTotal int NULL, Followup nvarchar(200) NULL, SHP int NULL, SHPPct float NULL, SHPAM int NULL, FollowUpTotal int NULL,
+    WFLTotal int NULL, WFLMember int NULL, WFLFVI int NULL, WFLVI int NULL, WFLVC int NULL, WFLNB int NULL,
+    DMMTotal int NULL, SOWTotal int NULL, PMTotal int NULL, CreatedBy int NULL, CreatedDate datetime NULL, ModifiedBy int NULL, ModifiedDate datetime NULL
+);
+GO
+CREATE TABLE dbo.tblCtcAttendanceReportSummary_Del (
+    ContactID int NOT NULL, AttendanceDate datetime NULL, GroupID int NULL, GroupName nvarchar(200) NULL,
+    GroupType nvarchar(100) NULL, LeaderName nvarchar(1000) NULL, TotalMembers int NULL, TotalAsscMembers int NULL,
+    WSTotal int NULL, WSMember int NULL, WSFVI int NULL, WSVI int NULL, WSVC int NULL, WSNB int NULL, WSAM int NULL,
+    LGTotal int NULL, LGMember int NULL, LGFVI int NULL, LGVI int NULL, LGVC int NULL, LGNB int NULL, LGAM int NULL,
+    ConvertTotal int NULL, Followup nvarchar(200) NULL, SHP int NULL, SHPPct float NULL, SHPAM int NULL, FollowUpTotal int NULL,
+    WFLTotal int NULL, WFLMember int NULL, WFLFVI int NULL, WFLVI int NULL, WFLVC int NULL, WFLNB int NULL,
+    DMMTotal int NULL, SOWTotal int NULL, PMTotal int NULL, CreatedBy int NULL, CreatedDate datetime NULL, ModifiedBy int NULL, ModifiedDate datetime NULL,
+    DeletedBy int NULL, DeletedDate datetime NULL
+);
+GO
+-- A group's administrators (role bit 1) may take attendance up to six months back.
+CREATE FUNCTION dbo.fnAtt_IsAttAdmin (@LoginID int, @GroupID int) RETURNS int AS
+BEGIN
+    RETURN CASE WHEN EXISTS (SELECT 1 FROM dbo.tblCtcRoleGDA GDA INNER JOIN dbo.tblCtcPersons P ON GDA.PersonID = P.PersonID
+        WHERE GDA.GroupID = @GroupID AND P.LoginID = @LoginID AND (GDA.ConsolidatedBitMask & 1) = 1) THEN 1 ELSE 0 END
+END
+GO
+-- A sheet may be saved for dates up to the type's MaxDaysBackdate days ago, and a saved sheet
+-- may be changed for LockAfterSubmitDays days after it was first saved.
+CREATE PROCEDURE dbo.spAtt_CanSaveAttendance @LoginID int, @RefAttContactID int, @ContactID int, @EventFrom datetime, @EventTo datetime,
+    @Success bit OUTPUT, @RetMsg nvarchar(1000) OUTPUT AS
+BEGIN
+    DECLARE @MaxDays int, @LockDays int, @Created datetime;
+    SELECT @MaxDays = ISNULL(MaxDaysBackdate, 0), @LockDays = ISNULL(LockAfterSubmitDays, 0) FROM dbo.tblAttSetupMain WHERE RefAttContactID = @RefAttContactID;
+    SELECT @Created = CreatedDate FROM dbo.tblCtcContact WHERE ContactID = @ContactID;
+    SET @Success = 0;
+    IF @MaxDays IS NULL
+        SET @RetMsg = N'Unknown attendance type.';
+    ELSE IF DATEDIFF(dd, @EventFrom, GETDATE()) > @MaxDays
+        SET @RetMsg = N'Attendance older than ' + CAST(@MaxDays AS nvarchar(10)) + N' days cannot be saved.';
+    ELSE IF @Created IS NOT NULL AND @LockDays > 0 AND DATEDIFF(dd, @Created, GETDATE()) > @LockDays
+        SET @RetMsg = N'This attendance is locked.';
+    ELSE
+    BEGIN
+        SET @Success = 1;
+        SET @RetMsg = N'';
+    END
+END
+GO
+-- The people holding the listed roles ('Role1|Role2|') in a group, in the order of the list.
+CREATE PROCEDURE dbo.spAtt_GetPersonsInGroupRoles @GroupID int, @Roles nvarchar(2000) AS
+BEGIN
+    SELECT GR.RoleName AS Role, P.RoleID AS RID, P.PersonID AS PID, P.DisplayName AS Name, P.LastName AS Surname, P.FirstName AS GivenName
+    FROM dbo.tblCtcRoleTags RT INNER JOIN dbo.tblCtcGroupRoles GR ON RT.TagName = GR.TagName INNER JOIN dbo.vwCtcPRoles P ON RT.RoleID = P.RoleID
+    WHERE GR.GroupID = @GroupID AND CHARINDEX(N'|' + GR.RoleName + N'|', N'|' + @Roles) > 0
+    ORDER BY CHARINDEX(N'|' + GR.RoleName + N'|', N'|' + @Roles), P.DisplayName;
+END
+GO
