@@ -1,4 +1,4 @@
-<%@ Page Language="VB" AutoEventWireup="false" Inherits="iEventAttendance.AssimilationForm_ZALVETRO_" %>
+<%@ Page Language="VB" AutoEventWireup="false" EnableEventValidation="false" Inherits="iEventAttendance.AssimilationForm_ZALVETRO_" %>
 <!DOCTYPE html>
 <html>
 <head id="Head1" runat="server"><title></title></head>

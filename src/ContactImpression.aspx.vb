@@ -134,7 +134,7 @@ Partial Public Class ContactImpression
     End Function
 
     Private Sub SaveData()
-        If Not Page.IsValid And FormValidate(lblError.Text) Then Exit Sub
+        If Not (Page.IsValid And FormValidate(lblError.Text)) Then Exit Sub
 
         Dim ContactID As Integer = NZInt(Subject.SelectedValue, 0)
         Dim LoginID As Integer = IGWebAppSecure.Main.GetCurrentLoginID()

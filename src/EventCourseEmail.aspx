@@ -1,4 +1,4 @@
-<%@ Page Language="VB" AutoEventWireup="false" Inherits="iEventAttendance.EventCourseEmail" %>
+<%@ Page Language="VB" AutoEventWireup="false" EnableEventValidation="false" Inherits="iEventAttendance.EventCourseEmail" %>
 <!DOCTYPE html>
 <html>
 <head><title>E-mail to the group</title></head>

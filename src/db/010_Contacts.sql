@@ -100,7 +100,7 @@ GO
 -- Each relationship is two rows, one each way, sharing a LinkID.
 CREATE TABLE dbo.tblCtcRelationships (
     RelationshipID int IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    LinkID int NOT NULL,
+    LinkID nvarchar(50) NOT NULL,
     RoleID_A int NOT NULL,
     RoleID_B int NOT NULL,
     RelKeyAB nvarchar(50) NOT NULL

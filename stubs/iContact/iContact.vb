@@ -76,7 +76,7 @@ Namespace iContact
                 Optional ByVal Reserved4 As Object = Nothing, Optional ByVal Reserved5 As Object = Nothing) As Boolean
             Dim Setup As DataTable = Db.Table("SELECT RelKeyAB, RelKeyBA FROM tblCtcRelationSetUp WHERE RelLookupID=@p0", RelLookupID)
             If Setup.Rows.Count = 0 OrElse RoleID_A <= 0 OrElse RoleID_B <= 0 Then Return False
-            Dim LinkID As Integer = Db.ToInt(Db.Scalar("SELECT ISNULL(MAX(LinkID), 0) + 1 FROM tblCtcRelationships"))
+            Dim LinkID As String = Guid.NewGuid().ToString("N")
             Db.NonQuery("INSERT INTO tblCtcRelationships (LinkID, RoleID_A, RoleID_B, RelKeyAB) VALUES (@p0, @p1, @p2, @p3); " &
                 "INSERT INTO tblCtcRelationships (LinkID, RoleID_A, RoleID_B, RelKeyAB) VALUES (@p0, @p2, @p1, @p4)",
                 LinkID, RoleID_A, RoleID_B, Setup.Rows(0)("RelKeyAB"), Setup.Rows(0)("RelKeyBA"))
@@ -84,7 +84,7 @@ Namespace iContact
         End Function
 
         Public Function RelationshipRemove(ByVal LinkID As String, Optional ByVal Reserved1 As Object = Nothing) As Boolean
-            Return Db.NonQuery("DELETE FROM tblCtcRelationships WHERE LinkID=@p0", Db.ToInt(LinkID)) > 0
+            Return Db.NonQuery("DELETE FROM tblCtcRelationships WHERE LinkID=@p0", LinkID) > 0
         End Function
 
         ''' <summary>Adds a follow-up log entry to a contact record; returns its id.</summary>
