@@ -73,6 +73,16 @@ Public Class VisitorCardTests
     End Sub
 
     <Fact>
+    Public Sub PostalCode_FillsTheAddressFromTheLookup()
+        Dim Code = CStr(Db.NewLoginID())
+        Db.Scalar("INSERT INTO tblCtcAddrLookup (Country, PostalCode, AddrP1, AddrP3) VALUES ('Singapore', @p0, '12 Grace Road', 'Singapore')", Code)
+        For Each Card In {"ImpressionCard", "ImpressionCard_SELDETIA"}
+            Dim Page = Html(Usher.PostBack(CardUrl(Card), New Dictionary(Of String, String) From {{"__EVENTTARGET", "PostalCode"}, {"Country", "Singapore"}, {"PostalCode", Code}}))
+            Assert.Contains("value=""12 Grace Road""", Page)
+        Next
+    End Sub
+
+    <Fact>
     Public Sub PreEventCard_RegistersTheVisitorAsANewFriendOfTheCategoryPresentBefore()
         Dim Pie = CInt(Db.Scalar("SELECT GroupID FROM tblCtcGroups WHERE GroupName='PIE' AND GroupType='Pre-Event'"))
         Dim Url = "PreEventVisitorCard.aspx?Cat=" & Pie & "&EN=Sunday+Service&ED=" & Uri.EscapeDataString(Today & " 10:00") & "&EDT=" & Uri.EscapeDataString(Today & " 12:00")
