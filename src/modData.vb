@@ -263,7 +263,9 @@ Public Module modData
 
     ''' <summary>UPDATE of Table setting Group's columns from their controls (and ExtraSet), "" when there is nothing to set.</summary>
     Public Function PG_GetUpdateSQL(ByVal Controls As ControlCollection, ByVal Group As String, ByVal Table As String, ByVal Where As String, Optional ByVal Reserved As String = "", Optional ByVal ExtraSet As String = "") As String
-        Dim Sets = PGFields(Controls, Group).Select(Function(F) F.Key & "=" & PGValue(F.Value)).ToList()
+        ' A column that ExtraSet also sets takes ExtraSet's value.
+        Dim Extra = Text.RegularExpressions.Regex.Matches(NZStr(ExtraSet), "(?:^|,)\s*(\w+)\s*=").Cast(Of Text.RegularExpressions.Match)().Select(Function(M) M.Groups(1).Value)
+        Dim Sets = PGFields(Controls, Group).Where(Function(F) Not Extra.Contains(F.Key, StringComparer.OrdinalIgnoreCase)).Select(Function(F) F.Key & "=" & PGValue(F.Value)).ToList()
         If NZStr(ExtraSet).Trim().TrimEnd(","c) <> "" Then Sets.Add(ExtraSet.Trim().TrimEnd(","c))
         If Sets.Count = 0 Then Return ""
         Return "UPDATE " & Table & " SET " & String.Join(",", Sets) & " WHERE " & Where
@@ -271,7 +273,9 @@ Public Module modData
 
     ''' <summary>INSERT into Table of Group's columns from their controls, then ExtraCols with ExtraVals.</summary>
     Public Function PG_GetInsertSQL(ByVal Controls As ControlCollection, ByVal Group As String, ByVal Table As String, ByVal ExtraCols As String, ByVal ExtraVals As String) As String
-        Dim Fields = PGFields(Controls, Group)
+        ' A column that ExtraCols also names takes ExtraVals' value.
+        Dim Extra = NZStr(ExtraCols).Split(","c).Select(Function(C) C.Trim())
+        Dim Fields = PGFields(Controls, Group).Where(Function(F) Not Extra.Contains(F.Key, StringComparer.OrdinalIgnoreCase)).ToList()
         Dim Cols = Fields.Select(Function(F) F.Key).ToList()
         Dim Vals = Fields.Select(Function(F) PGValue(F.Value)).ToList()
         If NZStr(ExtraCols) <> "" Then Cols.Add(ExtraCols) : Vals.Add(ExtraVals)
