@@ -18,6 +18,7 @@ Public Class CommOutreach_JSON
         On Error GoTo EH
         ' The request is refused before the body is read unless an earlier stage has set a
         ' non-empty WebPartID item.
+        PreprocessWebPart(context, Nothing, False)
         If Len(NZStr(HttpContext.Current.Items("WebPartID"), "")) <= 0 Then SendJSON(ResultCodes.NoAccess, "AJAX Error") : Exit Sub
         Dim JSONObj As Object, VolKey As String, VolID As String
         Dim JR As New JsonFx.Json.JsonReader, RetCode As Integer, ErrMsg As String

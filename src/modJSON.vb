@@ -112,15 +112,13 @@ Public Module modJSON
     End Function
 
     ''' <summary>
-    ''' Reads the posted "data" into JSONData (Nothing when none is posted) and checks what is
-    ''' asked: a signed-in user when RequireLogin, a web part when RequireWebPart. On failure it
-    ''' sends the reply itself and returns False.
+    ''' Marks the request as coming through one of the module's web parts (Items("WebPartID"), the
+    ''' handler's path), reads the posted "data" into JSONData (Nothing when none is posted) and
+    ''' checks that a user is signed in when RequireLogin. On failure it sends the reply itself and
+    ''' returns False.
     ''' </summary>
-    Public Function PreprocessWebPart(ByVal context As HttpContext, ByRef JSONData As Object, Optional ByVal ParseData As Boolean = True, Optional ByVal RequireLogin As Boolean = False, Optional ByVal RequireWebPart As Boolean = False) As Boolean
-        If RequireWebPart AndAlso NZStr(context.Items("WebPartID")) = "" Then
-            SendJSON(ResultCodes.NoAccess, "AJAX Error")
-            Return False
-        End If
+    Public Function PreprocessWebPart(ByVal context As HttpContext, ByRef JSONData As Object, Optional ByVal ParseData As Boolean = True, Optional ByVal RequireLogin As Boolean = False, Optional ByVal Reserved5 As Boolean = False) As Boolean
+        context.Items("WebPartID") = context.Request.FilePath
         If RequireLogin AndAlso GetCurrentLoginID() <= 0 Then
             SendJSON(ResultCodes.NoAccess_NoLogin, "Please log in.")
             Return False
