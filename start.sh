@@ -68,6 +68,9 @@ http {
     server {
         listen 127.0.0.1:$SITE_PORT;
         root $ROOT/src;
+        # The attendance pages open the visitor card as ../ImpressionCard/ImpressionCard.aspx, the
+        # folder it has in the host portal; here every page is at the root.
+        rewrite ^/ImpressionCard/(.*)\$ /\$1 last;
         location / {
             fastcgi_pass 127.0.0.1:$FASTCGI_PORT;
             include /etc/nginx/fastcgi_params;
