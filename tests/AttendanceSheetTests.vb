@@ -76,6 +76,15 @@ Public Class AttendanceSheetTests
     End Sub
 
     <Fact>
+    Public Sub SaveAtt_OfAPersonMarkedDelete_RemovesThemFromTheGroup_InOneReply()
+        Dim Sheet = JsonNode.Parse(Load().GetProperty("Data").GetRawText())
+        Sheet("RoleGroup")(0)("Persons")(1)("Role") = "Delete"
+        Dim Reply = Leader.Json("JSON.ashx", "SaveAtt", Sheet.ToJsonString())
+        Assert.Equal(0, Reply.GetProperty("ResultCode").GetInt32())
+        Assert.Equal(0, CInt(Db.Scalar("SELECT COUNT(*) FROM tblCtcRoleTags WHERE TagName=@p0", Name & "-M")))
+    End Sub
+
+    <Fact>
     Public Sub SaveAtt_RefusesADateTooFarBack()
         Dim Reply = Save(Date.Today.AddDays(-30).ToString("d MMM yyyy"))
         Assert.NotEqual(0, Reply.GetProperty("ResultCode").GetInt32())
