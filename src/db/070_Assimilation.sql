@@ -76,14 +76,12 @@ GO
 -- The number of follow-ups logged, and the dates of the first four.
 CREATE PROCEDURE dbo.spAsm_RecalcFollowups @AsmID int AS
 BEGIN
-    DECLARE @ContactID int;
+    DECLARE @ContactID int, @Count int, @D1 datetime, @D2 datetime, @D3 datetime, @D4 datetime;
     SELECT @ContactID = FollowupContactID FROM dbo.tblAsmAssimilation WHERE AssimilationID = @AsmID;
-    UPDATE dbo.tblAsmAssimilation SET
-        FollowupCount = (SELECT COUNT(*) FROM dbo.tblCtcContactFollowup WHERE ContactID = @ContactID AND FollowupType = N'Followup'),
-        FollowUpEventDate1 = (SELECT ContactDate FROM (SELECT ContactDate, ROW_NUMBER() OVER (ORDER BY ContactDate) AS N FROM dbo.tblCtcContactFollowup WHERE ContactID = @ContactID AND FollowupType = N'Followup') D WHERE N = 1),
-        FollowUpEventDate2 = (SELECT ContactDate FROM (SELECT ContactDate, ROW_NUMBER() OVER (ORDER BY ContactDate) AS N FROM dbo.tblCtcContactFollowup WHERE ContactID = @ContactID AND FollowupType = N'Followup') D WHERE N = 2),
-        FollowUpEventDate3 = (SELECT ContactDate FROM (SELECT ContactDate, ROW_NUMBER() OVER (ORDER BY ContactDate) AS N FROM dbo.tblCtcContactFollowup WHERE ContactID = @ContactID AND FollowupType = N'Followup') D WHERE N = 3),
-        FollowUpEventDate4 = (SELECT ContactDate FROM (SELECT ContactDate, ROW_NUMBER() OVER (ORDER BY ContactDate) AS N FROM dbo.tblCtcContactFollowup WHERE ContactID = @ContactID AND FollowupType = N'Followup') D WHERE N = 4)
+    SELECT @Count = COUNT(*), @D1 = MAX(CASE WHEN N = 1 THEN ContactDate END), @D2 = MAX(CASE WHEN N = 2 THEN ContactDate END),
+        @D3 = MAX(CASE WHEN N = 3 THEN ContactDate END), @D4 = MAX(CASE WHEN N = 4 THEN ContactDate END)
+    FROM (SELECT ContactDate, ROW_NUMBER() OVER (ORDER BY ContactDate) AS N FROM dbo.tblCtcContactFollowup WHERE ContactID = @ContactID AND FollowupType = N'Followup') D;
+    UPDATE dbo.tblAsmAssimilation SET FollowupCount = @Count, FollowUpEventDate1 = @D1, FollowUpEventDate2 = @D2, FollowUpEventDate3 = @D3, FollowUpEventDate4 = @D4
     WHERE AssimilationID = @AsmID;
 END
 GO
