@@ -8,7 +8,7 @@
 <form id="form1" runat="server">
 <asp:ScriptManager ID="ScriptManager1" runat="server" />
 <asp:Label ID="lblError" runat="server" ForeColor="Red" />
-Event <telerik:RadComboBox ID="Subject" runat="server" AutoPostBack="true" DataTextField="Subject" DataValueField="ContactID" />
+Event <telerik:RadComboBox ID="Subject" runat="server" AutoPostBack="true" DataTextField="Subject" DataValueField="ContactID" AppendDataBoundItems="true"><telerik:RadComboBoxItem Text="-Select Event-" Value="" /></telerik:RadComboBox>
 <br />Invited by <ict:iContactPickerACTB ID="InvitedBy" runat="server" />
 <br />Is this your first visit? <asp:RadioButtonList ID="FirstVisit" runat="server" RepeatDirection="Horizontal"><asp:ListItem Value="0">-</asp:ListItem><asp:ListItem Value="1">First time</asp:ListItem><asp:ListItem Value="2">Second time</asp:ListItem><asp:ListItem Value="3">More than twice</asp:ListItem></asp:RadioButtonList>
 Openness <asp:RadioButtonList ID="Openness" runat="server" RepeatDirection="Horizontal"><asp:ListItem Value="0">-</asp:ListItem><asp:ListItem Value="1">1</asp:ListItem><asp:ListItem Value="2">2</asp:ListItem><asp:ListItem Value="3">3</asp:ListItem><asp:ListItem Value="4">4</asp:ListItem><asp:ListItem Value="5">5</asp:ListItem></asp:RadioButtonList>

@@ -25,7 +25,7 @@
 <asp:Label ID="lblEventDateChkMsg" runat="server" Text="Please check the event date:" />
 <asp:Label ID="lblEventDateView" runat="server" /><br />
 <asp:Label ID="lblNoEvent" runat="server" Text="No meeting because" />
-<telerik:RadComboBox ID="cmbNoEventReason" runat="server" AutoPostBack="true" DataTextField="Description" DataValueField="Description" /><br />
+<telerik:RadComboBox ID="cmbNoEventReason" runat="server" AutoPostBack="true" DataTextField="Description" DataValueField="Description" AppendDataBoundItems="true"><telerik:RadComboBoxItem Text="" Value="" /></telerik:RadComboBox><br />
 <input type="hidden" id="ShowOverallTakeAttn" runat="server" />
 <div id="OverallTakeAttn" runat="server">Choose an event to take attendance.</div>
 <asp:Panel ID="PnlAA" runat="server">Additional counts

@@ -69,12 +69,14 @@ Public Class AssimilationTests
         Dim Url = "AssimilationFollowupDetails.aspx?AsmID=" & AsmID
         Dim Form = Html(Worker.PostBack(Url, New Dictionary(Of String, String) From {{"__EVENTTARGET", "RadGrid1$h$lnkAdd"}}))
         Assert.Contains("Coach " & Name & " (Counsellor)", Form)
-        Dim Saved = Html(Worker.PostBack(Url, New Dictionary(Of String, String) From {{"RadGrid1$n$dtContactDate", Date.Today.ToString("yyyy-MM-dd")}, {"RadGrid1$n$By", "rbCounsellor"},
-            {"RadGrid1$n$txtDetails", "Called, will visit"}, {"RadGrid1$n$btnUpdate", "Save"}}, Form))
+        Dim Saved = Html(Worker.PostBack(Url, New Dictionary(Of String, String) From {{"RadGrid1$n$txtDetails", "Called, will visit"}, {"RadGrid1$n$btnUpdate", "Save"}}, Form))
         Assert.Contains("Called, will visit", Saved)
         Assert.Equal(1, CInt(Db.Scalar("SELECT FollowupCount FROM tblAsmAssimilation WHERE AssimilationID=@p0", AsmID)))
         Assert.Contains("Coach " & Name, CStr(Db.Scalar("SELECT CounsellorName FROM vwAsmAssimilationList WHERE AssimilationID=@p0 AND CounsellorFirstContactDate IS NOT NULL", AsmID)))
         Dim Row = Text.RegularExpressions.Regex.Match(Saved, "id=""RadGrid1_(i\d+)""((?!</tr>).)*Called, will visit", Text.RegularExpressions.RegexOptions.Singleline).Groups(1).Value
+        Form = Html(Worker.PostBack(Url, New Dictionary(Of String, String) From {{"__EVENTTARGET", "RadGrid1$" & Row & "$btnEdit"}}, Saved))
+        Saved = Html(Worker.PostBack(Url, New Dictionary(Of String, String) From {{"RadGrid1$e$btnUpdate", "Save"}}, Form))
+        Assert.Equal(1, CInt(Db.Scalar("SELECT COUNT(*) FROM tblCtcContactFollowup WHERE Message='Called, will visit' AND ContactDate=@p1 AND ContactID=(SELECT FollowupContactID FROM tblAsmAssimilation WHERE AssimilationID=@p0)", AsmID, Date.Today)))
         Html(Worker.PostBack(Url, New Dictionary(Of String, String) From {{"__EVENTTARGET", "RadGrid1$" & Row & "$btnDelete"}}, Saved))
         Assert.Equal(0, CInt(Db.Scalar("SELECT FollowupCount FROM tblAsmAssimilation WHERE AssimilationID=@p0", AsmID)))
     End Sub

@@ -29,9 +29,9 @@ Public Class AttendanceTests
         Return Html(Leader.PostBack(Page & "?GroupID=" & GroupID, New Dictionary(Of String, String) From {{"__EVENTTARGET", "Subject"}, {"Subject", "Cell Group Meeting"}}))
     End Function
 
-    ''' <summary>Ticks everyone of the regulars grid as present after the meeting and saves.</summary>
+    ''' <summary>Ticks everyone of the regulars grid as present after the meeting, counts 3 more and saves.</summary>
     Private Function SaveAllPresent(ByVal Page As String, ByVal Form As String) As String
-        Dim Fields As New Dictionary(Of String, String) From {{"__EVENTTARGET", "btnSave"}}
+        Dim Fields As New Dictionary(Of String, String) From {{"__EVENTTARGET", "btnSave"}, {"AddnAtt1", "3"}}
         For Each M As Match In Regex.Matches(Form, "name=""(dgRegulars\$[^""]*\$txtPost\d?)""[^>]*value=""0""")
             Fields(M.Groups(1).Value) = "P"
         Next
@@ -50,11 +50,21 @@ Public Class AttendanceTests
         Assert.Contains("Attendance successfully saved", SaveAllPresent("EventAttendance.aspx", Form))
         Dim CID = EventID()
         Assert.Equal(2, CInt(Db.Scalar("SELECT COUNT(*) FROM tblCtcContactInfo WHERE ContactID=@p0 AND Status LIKE '_PRR'", CID)))
+        Assert.Equal(1, CInt(Db.Scalar("SELECT COUNT(*) FROM tblAttendanceType WHERE ContactID=@p0 AND AddnAtt1=3 AND ISNULL(NoEventReason, '')=''", CID)))
         Dim Reopened = Leader.GetText("EventAttendance.aspx?GroupID=" & GroupID & "&CID=" & CID)
         Assert.Equal(2, Regex.Matches(Reopened, "name=""dgRegulars\$[^""]*\$txtPost\d?""[^>]*value=""P""").Count)
         Dim History = Leader.GetText("AttendanceHistory.aspx?GroupID=" & GroupID)
         Assert.Contains("EventAttendance.aspx?GroupID=" & GroupID & "&amp;CID=" & CID, History)
-        Assert.Matches("id=""dgAttendanceHistory_i0_lblTotal"">(0 / )?2<", History)
+        Assert.Matches("id=""dgAttendanceHistory_i0_lblTotal"">(0 / )?5<", History)
+    End Sub
+
+    <Fact>
+    Public Sub MeetingNotHeld_SavesItsReasonWithoutCounts_AndShowsItOnReopen()
+        Dim Reason = "No meeting - public holiday"
+        Dim Saved = Html(Leader.PostBack("EventAttendance.aspx?GroupID=" & GroupID, New Dictionary(Of String, String) From {{"__EVENTTARGET", "btnSave"}, {"cmbNoEventReason", Reason}, {"AddnAtt1", "3"}}, ChooseEvent("EventAttendance.aspx")))
+        Assert.Contains("Attendance successfully saved", Saved)
+        Assert.Equal(1, CInt(Db.Scalar("SELECT COUNT(*) FROM tblAttendanceType WHERE ContactID=@p0 AND AddnAtt1=0 AND NoEventReason=@p1", EventID(), Reason)))
+        Assert.Contains("<option value=""" & Reason & """ selected=""selected"">", Leader.GetText("EventAttendance.aspx?GroupID=" & GroupID & "&CID=" & EventID()))
     End Sub
 
     <Fact>

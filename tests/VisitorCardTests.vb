@@ -96,7 +96,7 @@ Public Class VisitorCardTests
     End Sub
 
     <Fact>
-    Public Sub ContactImpression_ReviewsAnEarlierImpression_AndRefusesTheLatest()
+    Public Sub ContactImpression_SavesTheLatestImpression_AndRefusesNoEvent()
         Dim RoleID = Db.NewPerson("Imp " & Name)
         Dim PersonID = CInt(Db.Scalar("SELECT PersonID FROM tblCtcRoles WHERE RoleID=@p0", RoleID))
         Assert.StartsWith("No Impression records found", Usher.GetText("ContactImpression.aspx?PID=" & PersonID))
@@ -106,11 +106,10 @@ Public Class VisitorCardTests
         Next
         Dim Url = "ContactImpression.aspx?PID=" & PersonID
         Dim Page = Usher.GetText(Url)
-        Assert.Contains("First reason", Page)
-        Dim Saved = Html(Usher.PostBack(Url, New Dictionary(Of String, String) From {{"ReasonsForVisit", "Changed reason"}, {"btnSave", "Save"}}, Page))
-        Assert.Equal(1, CInt(Db.Scalar("SELECT COUNT(*) FROM tblCtcEventImpression WHERE RoleID=@p0 AND ReasonsForVisit='Changed reason'", RoleID)))
-        Dim Latest = Regex.Match(Page, "<option value=""(\d+)"">").Groups(1).Value
-        Saved = Html(Usher.PostBack(Url, New Dictionary(Of String, String) From {{"Subject", Latest}, {"ReasonsForVisit", "Not saved"}, {"btnSave", "Save"}}, Page))
+        Assert.Contains("Second reason", Page)
+        Html(Usher.PostBack(Url, New Dictionary(Of String, String) From {{"ReasonsForVisit", "Changed reason"}, {"btnSave", "Save"}}, Page))
+        Assert.Equal("Changed reason", CStr(Db.Scalar("SELECT ReasonsForVisit FROM tblCtcEventImpression WHERE RoleID=@p0 AND ContactID=(SELECT MAX(ContactID) FROM tblCtcEventImpression WHERE RoleID=@p0)", RoleID)))
+        Dim Saved = Html(Usher.PostBack(Url, New Dictionary(Of String, String) From {{"Subject", "-Select Event-"}, {"ReasonsForVisit", "Not saved"}, {"btnSave", "Save"}}, Page))
         Assert.Contains("Please select an Event", Saved)
         Assert.Equal(0, CInt(Db.Scalar("SELECT COUNT(*) FROM tblCtcEventImpression WHERE RoleID=@p0 AND ReasonsForVisit='Not saved'", RoleID)))
     End Sub

@@ -46,6 +46,8 @@ Namespace Telerik.Web.UI
         Implements IPostBackDataHandler
 
         Private ReadOnly _Items As New RadComboBoxItemCollection
+        ''' <summary>A SelectedValue set before the items are bound, chosen once they are.</summary>
+        Private PendingValue As String
 
         Public Event SelectedIndexChanged(ByVal sender As Object, ByVal e As RadComboBoxSelectedIndexChangedEventArgs)
 
@@ -53,6 +55,7 @@ Namespace Telerik.Web.UI
         Public Property DataTextField As String = ""
         Public Property DataValueField As String = ""
         Public Property AutoPostBack As Boolean
+        Public Property AppendDataBoundItems As Boolean
         Public Property AllowCustomText As Boolean
         Public Property EmptyMessage As String = ""
 
@@ -71,6 +74,7 @@ Namespace Telerik.Web.UI
             Set(ByVal value As Integer)
                 ViewState("SelectedIndex") = value
                 ViewState("Text") = Nothing
+                PendingValue = Nothing
             End Set
         End Property
 
@@ -86,6 +90,7 @@ Namespace Telerik.Web.UI
             End Get
             Set(ByVal value As String)
                 SelectedIndex = _Items.FindItemIndexByValue(value)
+                PendingValue = value
             End Set
         End Property
 
@@ -111,7 +116,7 @@ Namespace Telerik.Web.UI
         Protected Overrides Sub OnDataBinding(ByVal e As EventArgs)
             MyBase.OnDataBinding(e)
             If DataSource Is Nothing Then Return
-            _Items.Clear()
+            If Not AppendDataBoundItems Then _Items.Clear()
             ViewState("SelectedIndex") = Nothing
             ViewState("Text") = Nothing
             Dim Rows As IEnumerable = If(TypeOf DataSource Is DataTable, CType(DataSource, DataTable).DefaultView, CType(DataSource, IEnumerable))
@@ -120,6 +125,7 @@ Namespace Telerik.Web.UI
                 Dim Value As String = If(DataValueField = "", Text, Convert.ToString(DataBinder.Eval(Row, DataValueField)))
                 _Items.Add(New RadComboBoxItem(Text, Value))
             Next
+            If PendingValue IsNot Nothing AndAlso _Items.FindItemIndexByValue(PendingValue) >= 0 Then SelectedValue = PendingValue
         End Sub
 
         Protected Overrides Function SaveViewState() As Object
@@ -163,7 +169,7 @@ Namespace Telerik.Web.UI
                 writer.RenderBeginTag("datalist")
             End If
             For i As Integer = 0 To _Items.Count - 1
-                writer.AddAttribute(HtmlTextWriterAttribute.Value, If(AllowCustomText, _Items(i).Text, _Items(i).Value))
+                writer.AddAttribute(HtmlTextWriterAttribute.Value, If(AllowCustomText, _Items(i).Text, OptionValue(_Items(i))))
                 If i = SelectedIndex AndAlso Not AllowCustomText Then writer.AddAttribute(HtmlTextWriterAttribute.Selected, "selected")
                 writer.RenderBeginTag(HtmlTextWriterTag.Option)
                 writer.WriteEncodedText(_Items(i).Text)
@@ -171,6 +177,11 @@ Namespace Telerik.Web.UI
             Next
             If AllowCustomText Then writer.RenderEndTag()
         End Sub
+
+        ''' <summary>What an option posts: the item's Value, or its Text when it has none, as the chosen item is kept whatever its Value.</summary>
+        Private Shared Function OptionValue(ByVal Item As RadComboBoxItem) As String
+            Return If(Item.Value = "", Item.Text, Item.Value)
+        End Function
 
         Public Function LoadPostData(ByVal postDataKey As String, ByVal postCollection As NameValueCollection) As Boolean Implements IPostBackDataHandler.LoadPostData
             Dim Posted As String = postCollection(postDataKey)
@@ -181,7 +192,7 @@ Namespace Telerik.Web.UI
                 ViewState("SelectedIndex") = Index
                 ViewState("Text") = If(Index >= 0, Nothing, Posted)
             Else
-                SelectedValue = Posted
+                SelectedIndex = _Items.FindIndex(Function(I) String.Equals(OptionValue(I), Posted, StringComparison.OrdinalIgnoreCase))
             End If
             Return OldText <> Text
         End Function

@@ -315,6 +315,11 @@ Namespace Telerik.Web.UI
             BindFromSource()
         End Sub
 
+        ''' <summary>Binds the items from DataSource once; ItemDataBound's changes are not bound over again.</summary>
+        Public Overrides Sub DataBind()
+            OnDataBinding(EventArgs.Empty)
+        End Sub
+
         Private Sub BindFromSource()
             RaiseEvent NeedDataSource(Me, New GridNeedDataSourceEventArgs)
             DataBind()
@@ -457,7 +462,8 @@ Namespace Telerik.Web.UI
             Next
             writer.AddAttribute(HtmlTextWriterAttribute.Id, ClientID)
             writer.RenderBeginTag(HtmlTextWriterTag.Div)
-            Table.RenderControl(writer)
+            ' Without indenting, as a text area's content would start with the indent's tabs.
+            Table.RenderControl(New HtmlTextWriter(writer.InnerWriter, ""))
             writer.RenderEndTag()
         End Sub
 
