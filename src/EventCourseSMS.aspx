@@ -1,4 +1,12 @@
 <%@ Page Language="VB" AutoEventWireup="false" Inherits="iEventAttendance.EventCourseSMS" %>
+<script runat="server">
+    ' Mono drops the form's onsubmit when it writes its own for the validators; .NET moves it into the submit statements, as here.
+    Protected Overrides Sub OnPreRender(ByVal e As EventArgs)
+        MyBase.OnPreRender(e)
+        ClientScript.RegisterOnSubmitStatement(GetType(HtmlForm), "OnSubmitScript", Form.Attributes("onsubmit"))
+        Form.Attributes.Remove("onsubmit")
+    End Sub
+</script>
 <!DOCTYPE html>
 <html>
 <head><title>SMS to the group</title></head>

@@ -97,6 +97,22 @@ Public Class CourseTests
     End Sub
 
     <Fact>
+    Public Sub NewVisitorSignsUpInTheBrowser()
+        Dim Own As New CourseFixture, Name As String = Db.Unique("Eve")
+        Using Browser As New Browser
+            Browser.Open("EventSignup.aspx?GID=" & Own.GroupID)
+            For Each F In {("txtusername", Name & "@example.org"), ("txtfirstname", Name), ("txtlastname", "Tan"), ("txtnric", "S7654321A"), ("txtcontactno", "61234567"), ("txtmobile", "91234567"), ("txtemailaddress", Name & "@example.org")}
+                Browser.Type(F.Item1, F.Item2)
+            Next
+            Browser.Click("button[onclick='signUp()']")
+            Assert.Contains("you are registered", Browser.TextOf("result"))
+        End Using
+        Assert.Equal(1, CInt(Db.Scalar("SELECT COUNT(*) FROM tblCtcRegistration WHERE EventGID=@p0 AND FirstName=@p1", Own.GroupID, Name)))
+        Dim Root As String = Path.GetFullPath(Path.Combine(AppContext.BaseDirectory, "..", "..", "..", ".."))
+        Assert.Contains(Directory.GetFiles(Path.Combine(Root, "src", "App_Data", "Mail"), "*.eml"), Function(F) File.ReadAllText(F).Contains(Own.Title & " evenings"))
+    End Sub
+
+    <Fact>
     Public Sub FullCourseTakesNoMore()
         Dim Site As New Site
         For i As Integer = 1 To 2
@@ -134,11 +150,13 @@ Public Class CourseTests
     Public Sub RegisteringAMemberRunsTheSignUpProcedure()
         Dim Login As Integer = Db.NewLoginID()
         Dim Name As String = Db.Unique("Dee")
+        Db.Scalar("UPDATE tblCtcRoles SET Email1='' WHERE RoleID=@p0", Db.NewPerson(Db.Unique("Blank")))
         Dim RoleID As Integer = Db.NewPerson(Name, Login)
         Dim Site As New Site(Login)
         Assert.Equal(Name, Tbl(Site.Json("JSON.ashx", "GetMembers")).GetProperty("Rows")(0)(1).GetString())
         Assert.Contains(Name, Site.Json("JSON.ashx", "GetVisitorInfo", "{""DisplayName"":""" & Name & """}").ToString())
         Assert.Contains(Name, Site.Json("JSON.ashx", "EvtLoginInfo", "{""Username"":""nobody""}").ToString())
+        Assert.Contains(Name, Site.Json("JSON.ashx", "EventLogin", "{""Username"":""""}").ToString())
         Dim Reply = Site.Json("JSON.ashx", "Register", "{""EGID"":" & Course.GroupID & ",""RegCat"":""Participant"",""RegDetails"":[{""FieldName"":""full_name"",""FieldData"":""" & Name & """},{""FieldName"":""member"",""FieldData"":""" & Name & """}]}")
         Assert.Equal(0, Reply.GetProperty("ResultCode").GetInt32())
         Dim RegID As Integer = CInt(Db.Scalar("SELECT RegID FROM tblCtcRegistration WHERE DisplayName=@p0", Name))

@@ -61,6 +61,22 @@ Public Class MessagingTests
     End Sub
 
     <Fact>
+    Public Sub SubjectTypedInTheBrowserIsStoredAsTyped()
+        Dim G = NewGroup()
+        Dim Message As String = Db.Unique("Agenda ")
+        Using Browser As New Browser(G.Login)
+            Browser.Open("EventCourseSMS.aspx?GroupID=" & G.GroupID)
+            Browser.PostBack("input[value='" & G.Tag & "']")
+            Browser.Type("txtSubject", "C++ meetup: 100% free & open")
+            Browser.Type("txtmsg", Message)
+            Browser.Click("#btnSend")
+            Assert.Contains("sent out to 2 recepients", Browser.Answer())
+            Browser.WaitFor(Function(D) D.PageSource.Contains("Your request is being processed"))
+        End Using
+        Assert.Equal("C++ meetup: 100% free & open", CStr(Db.Scalar("SELECT Subject FROM tblCtcContact WHERE Medium='SMS' AND Message=@p0", Message)))
+    End Sub
+
+    <Fact>
     Public Sub PagesNeedAGroup()
         Assert.Equal("Missing GroupID - cannot continue.", New Site().GetText("EventCourseSMS.aspx"))
     End Sub

@@ -65,6 +65,23 @@ Public Class RegistrationAdminTests
     End Sub
 
     <Fact>
+    Public Sub RenamingAParticipantInTheBrowserKeepsTheirOtherDetails()
+        Evt.Register(New Site, ",[""Email|2"",""ben@example.org""],[""ContactNo|2"",""98765432""],[""NRIC|2"",""S1234567D""],[""Gender|2"",""M""],[""DOB|2"",""2001-02-03""],[""NOKName|2"",""Ann Lee""],[""NOKContactNo|2"",""91112222""]")
+        Dim RegID As Integer = CInt(Db.Scalar("SELECT MAX(RegID) FROM tblEvtRegistration WHERE EventGID=@p0", Evt.EventGID))
+        Const Details As String = "SELECT Email, Mobile, EntityKey, Sex, BirthDate, NOKName, NOKContactNo FROM tblEvtRegIndexMain WHERE RegID=@p0 AND RegIndex=2"
+        Dim Before = Db.Table(Details, RegID).Rows(0).ItemArray
+        Using Browser As New Browser
+            Browser.Open("ParticipantListing_Hope.aspx?GroupID=" & Evt.EventGID)
+            Browser.WaitFor(Function(D) D.FindElement(OpenQA.Selenium.By.XPath("//tr[td[1]='" & RegID & "' and td[2]='2']//button[@data-do='Edit']"))).Click()
+            Browser.Answer("Benny")
+            Browser.Answer("Lee")
+            Browser.Answer()
+        End Using
+        Assert.Equal("Benny Lee", CStr(Db.Scalar("SELECT DisplayName FROM tblEvtRegIndexMain WHERE RegID=@p0 AND RegIndex=2", RegID)))
+        Assert.Equal(Before, Db.Table(Details, RegID).Rows(0).ItemArray)
+    End Sub
+
+    <Fact>
     Public Sub ConfirmationMailIsQueued()
         Dim Mail As String = Db.Unique("m") & "@example.org"
         Dim Reply = New Site().Json("JSON.ashx", "SendConfirmation", "{""MainEmail"":""" & Mail & """,""FromAddress"":""events@example.org"",""Subject"":""Your booking"",""URL"":""http://x/RegCfm.aspx""}")
@@ -81,6 +98,8 @@ Public Class RegistrationAdminTests
         Dim Xlsx = Site.PostBack("ParticipantListing_PRIBEVAN.aspx?GroupID=" & Evt.EventGID, New Dictionary(Of String, String) From {{"GroupingReport", "Grouping report"}})
         Assert.Equal("application/vnd.openxmlformats-officedocument.spreadsheetml.sheet", Xlsx.Content.Headers.ContentType.MediaType)
         Assert.Equal(CByte(AscW("P"c)), Xlsx.Content.ReadAsByteArrayAsync().Result(0))
+        Dim Raw = Site.PostBack("RegListing_Hope.aspx?GroupID=" & Evt.EventGID, New Dictionary(Of String, String) From {{"ExportRaw", "Export raw data"}})
+        Assert.Equal("Raw-RegistrationListing.xlsx", Raw.Content.Headers.ContentDisposition.FileName.Trim(""""c))
     End Sub
 
 End Class

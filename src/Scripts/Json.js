@@ -3,7 +3,8 @@ function jsonPost(action, data, done, handler) {
     var req = new XMLHttpRequest();
     req.open('POST', (handler || 'JSON.ashx') + '?Action=' + action);
     req.setRequestHeader('Content-Type', 'application/x-www-form-urlencoded');
-    req.onload = function () { done(JSON.parse(req.responseText)); };
+    // A handler that finds nothing may reply with an empty body.
+    req.onload = function () { done(req.responseText ? JSON.parse(req.responseText) : null); };
     req.send('data=' + encodeURIComponent(JSON.stringify(data)));
 }
 

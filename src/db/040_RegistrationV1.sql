@@ -127,7 +127,8 @@ GO
 -- The details of the signed-in login's person, or of the person whose e-mail is Username.
 CREATE FUNCTION dbo.tfEvt_GetExistUserDetails (@Username nvarchar(150), @LoginID int) RETURNS TABLE AS
 RETURN (SELECT TOP 1 P.RoleID, P.PersonID, P.DisplayName, P.FirstName, P.LastName, P.EntityKey, P.Email1, P.Tel1, P.Mobile
-    FROM dbo.vwCtcPRoles P WHERE (@LoginID > 0 AND P.LoginID = @LoginID) OR P.Email1 = @Username ORDER BY P.RoleID)
+    FROM dbo.vwCtcPRoles P WHERE (@LoginID > 0 AND P.LoginID = @LoginID) OR (@Username <> '' AND P.Email1 = @Username)
+    ORDER BY CASE WHEN @LoginID > 0 AND P.LoginID = @LoginID THEN 0 ELSE 1 END, P.RoleID)
 GO
 -- Whom a login may register: its own person and the persons related to it.
 CREATE FUNCTION dbo.tfEvt_GetLoginVisitors (@LoginID int) RETURNS TABLE AS
@@ -147,7 +148,8 @@ RETURN (SELECT RoleID, PersonID, DisplayName, GroupID FROM dbo.fnCtc_GetLoginMem
 GO
 -- The participants of a registration.
 CREATE FUNCTION dbo.tfEvt_GetRegDetailByID (@RegID int) RETURNS TABLE AS
-RETURN (SELECT M.RegID, M.RegIndex, M.DisplayName, M.FirstName, M.LastName, M.Email, M.Mobile, M.Tel, M.Sex, M.IndexCategory
+RETURN (SELECT M.RegID, M.RegIndex, M.DisplayName, M.FirstName, M.LastName, M.Email, M.Mobile, M.Tel, M.Sex, M.IndexCategory,
+    M.EntityKey, M.BirthDate, M.NOKName, M.NOKContactNo
     FROM dbo.tblEvtRegIndexMain M WHERE M.RegID = @RegID)
 GO
 -- Registers a user for a course (GroupID) in RoleName; ResultMsg tells the outcome.

@@ -99,6 +99,7 @@ Namespace BizCubeMain
                     Next
                 Next
             Next
+            If Not FileName.EndsWith(".xlsx", StringComparison.OrdinalIgnoreCase) Then FileName &= ".xlsx"
             SendFile(FileName, "application/vnd.openxmlformats-officedocument.spreadsheetml.sheet", Sub(S) Book.Write(S))
         End Sub
 
