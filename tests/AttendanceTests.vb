@@ -88,14 +88,16 @@ Public Class AttendanceTests
         Assert.Equal("Missing GroupID - cannot continue.", Member.GetText("EventAttendance.aspx"))
     End Sub
 
-    <Fact>
-    Public Sub NewFriendFromTheImpressionCard_IsAddedAndSavedAsNewFriend()
+    <Theory>
+    <InlineData("EventAttendance.aspx")>
+    <InlineData("EventAttendance3.aspx")>
+    Public Sub NewFriendFromTheImpressionCard_IsAddedAndSavedAsNewFriend(ByVal Page As String)
         Dim Friend1 = Db.NewPerson("Fay " & Name)
-        Dim Form = ChooseEvent("EventAttendance3.aspx")
-        Form = Html(Leader.PostBack("EventAttendance3.aspx?GroupID=" & GroupID, New Dictionary(Of String, String) From {{"__EVENTARGUMENT", "_LoadIntegrationGuest:" & Friend1}}, Form))
+        Dim Form = ChooseEvent(Page)
+        Form = Html(Leader.PostBack(Page & "?GroupID=" & GroupID, New Dictionary(Of String, String) From {{"__EVENTARGUMENT", "_LoadIntegrationGuest:" & Friend1}}, Form))
         Assert.Contains("New Friend Fay " & Name & " added/updated.", Form)
         Dim Fields As New Dictionary(Of String, String) From {{"__EVENTTARGET", "btnSave"}, {"dgIGNew$i0$txtPost", "P"}}
-        Dim Saved = Html(Leader.PostBack("EventAttendance3.aspx?GroupID=" & GroupID, Fields, Form))
+        Dim Saved = Html(Leader.PostBack(Page & "?GroupID=" & GroupID, Fields, Form))
         Assert.Contains("Attendance successfully saved", Saved)
         Assert.Equal("0PIN", CStr(Db.Scalar("SELECT Status FROM tblCtcContactInfo WHERE ContactID=@p0 AND RoleID=@p1", EventID(), Friend1)))
         Assert.Equal(1, CInt(Db.Scalar("SELECT COUNT(*) FROM tblCtcRoleTags WHERE RoleID=@p0 AND TagName=@p1", Friend1, Name & "-N")))
