@@ -153,6 +153,7 @@ Partial Public Class AssimilationForm
         If RoleID > 0 Then
             MSVal = NZStr(ExecSQLScalar("SELECT TOP 1 FieldData FROM tblCtcRoleData WHERE FieldName='Profile\Marital Status' AND RoleID=" & RoleID), "")
             Select Case LCase(MSVal)
+                Case ""
                 Case "single"
                     MS_Single.Checked = True
                 Case "married"
@@ -246,6 +247,7 @@ Partial Public Class AssimilationForm
         'Save the core records
         If RoleID <= 0 Then
             RoleID = NZInt(CreatePersonRoleContact3(rblTitle.SelectedValue, FirstName.Text, MiddleName.Text, LastName.Text, , DisplayName, , , , , , , "Default", , , , , , , , , , , , , , , , , , , lblError.Text, iContact.iContact.PersonRoleContactReturn.RoleID), 0)
+            ViewState("RoleID") = RoleID
         End If
 
         AsmPersonID = NZInt(ExecSQLScalar("SELECT PersonID FROM tblCtcRoles WHERE RoleID=" & RoleID), 0)
@@ -315,6 +317,7 @@ Partial Public Class AssimilationForm
             SQL += "; SELECT SCOPE_IDENTITY();"
 
             AsmID = NZInt(ExecSQLScalar(SQL), 0)
+            ViewState("AsmID") = AsmID
             If AsmID <= 0 Then
                 Page.ClientScript.RegisterClientScriptBlock(Me.GetType(), "Err", "<script language='javascript'>alert('Failed to save Follow-up (Asm) - please try again and check with support if this happens again.');</script>")
                 Exit Sub
