@@ -155,6 +155,7 @@ Public Class AssimilationForm_SELDETIA
                 Case "single" : MS_Single.Checked = True
                 Case "married" : MS_Married.Checked = True
                 Case "divorced" : MS_Divorced.Checked = True
+                Case ""
                 Case Else : MS_Others.Checked = True : MS_OthersTxt.Text = MSVal
             End Select
             NoOfChildren.Text = NZStr(ExecSQLScalar("SELECT TOP 1 FieldData FROM tblCtcRoleData WHERE FieldName='Profile\No of Children' AND RoleID=" & CStr(RoleID), 240, False, ""), "")
@@ -219,6 +220,7 @@ Public Class AssimilationForm_SELDETIA
 
         If RoleID <= 0 Then RoleID = NZInt(iContact.iContact.CreatePersonRoleContact3(rblTitle.SelectedValue, FirstName.Text, MiddleName.Text, LastName.Text, Nothing, DisplayName, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, "Default", Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, lblError.Text, iContact.iContact.PersonRoleContactReturn.RoleID), 0)
 
+        If RoleID > 0 Then ViewState("RoleID") = RoleID
         PersonID = NZInt(ExecSQLScalar("SELECT PersonID FROM tblCtcRoles WHERE RoleID=" & CStr(RoleID), 240, False, ""), 0)
         If PersonID <= 0 Or RoleID <= 0 Then Page.ClientScript.RegisterClientScriptBlock(Me.GetType, "Err", "<script language='javascript'>alert('Failed to save Follow-up - please try again and check with support if this happens again.');</script>") : Exit Sub
 
@@ -274,6 +276,7 @@ Public Class AssimilationForm_SELDETIA
             strSQL = PG_GetInsertSQL(Controls, "Asm", "tblAsmAssimilation", "Status,RoleID,PersonID,EntryPoint,InvitedbyRoleID,CounsellorRoleID,FollowupRoleID,AssignedGroupID,CreatedDate,ModifiedDate,CreatedBy,ModifiedBy", "'Open'," & RoleID & "," & PersonID & "," & SQLQuotes(FinalEntryPoint, DBType.DBStringN) & "," & InvitedByRoleID.RoleID & "," & CounsellorRoleID.RoleID & "," & FollowupRoleID.RoleID & "," & AssignedGroupID.GroupID & ",GETDATE(),GETDATE()," & CurLoginID & "," & CurLoginID) : strSQL &= "; SELECT SCOPE_IDENTITY();"
             AsmID = NZInt(ExecSQLScalar(strSQL, 240, False, ""), 0)
             If AsmID <= 0 Then Page.ClientScript.RegisterClientScriptBlock(Me.GetType, "Err", "<script language='javascript'>alert('Failed to save Follow-up (Asm) - please try again and check with support if this happens again.');</script>") : Exit Sub
+            ViewState("AsmID") = AsmID
         Else
             strSQL = PG_GetUpdateSQL(Controls, "Asm", "tblAsmAssimilation", "AssimilationID=" & AsmID, "", "EntryPoint=" & SQLQuotes(FinalEntryPoint, DBType.DBStringN) & ",InvitedbyRoleID=" & InvitedByRoleID.RoleID & ",CounsellorRoleID=" & CounsellorRoleID.RoleID & ",FollowupRoleID=" & FollowupRoleID.RoleID & ",AssignedGroupID=" & AssignedGroupID.GroupID & ",ModifiedDate=GETDATE(), ModifiedBy=" & CurLoginID)
             If ExecSQLNonQuery(strSQL, 240, False, "") <= 0 Then Page.ClientScript.RegisterClientScriptBlock(Me.GetType, "Err", "<script language='javascript'>alert('Failed to save Follow-up (Asm) - please try again and check with support if this happens again.');</script>") : Exit Sub
