@@ -156,6 +156,7 @@ Public Class AssimilationForm_ZALVETRO_
             CurrMs = NZStr(ExecSQLScalar("SELECT TOP 1 FieldData FROM tblCtcRoleData WHERE FieldName='Profile\Marital Status' AND RoleID=" & RoleID, 240, False, ""), "")
 
             Select Case LCase(CurrMs)
+                Case ""
                 Case "single"
                     MS_Single.Checked = True
                 Case "married"
@@ -275,6 +276,7 @@ Public Class AssimilationForm_ZALVETRO_
         If RoleID <= 0 Then
             'Create new person/role
             RoleID = NZInt(iContact.iContact.CreatePersonRoleContact3(rblTitle.SelectedValue, FirstName.Text, MiddleName.Text, LastName.Text, , DisplayName, , , , , , , "Default", , , , , , , , , , , , , , , , , , , lblError.Text, iContact.iContact.PersonRoleContactReturn.RoleID), 0)
+            ViewState("RoleID") = RoleID
         End If
 
         PersonID = NZInt(ExecSQLScalar("SELECT PersonID FROM tblCtcRoles WHERE RoleID=" & RoleID, 240, False, ""), 0)
@@ -369,6 +371,7 @@ Public Class AssimilationForm_ZALVETRO_
                 Page.ClientScript.RegisterClientScriptBlock(Me.GetType, "Err", "<script language='javascript'>alert('Failed to save Follow-up (Asm) - please try again and check with support if this happens again.');</script>")
                 Exit Sub
             End If
+            ViewState("AsmID") = AsmID
 
         Else
             SQL = PG_GetUpdateSQL(Controls, "Asm", "tblAsmAssimilation", "AssimilationID=" & AsmID, "", "EntryPoint=" & SQLQuotes(EntryPointVal, modData.DBType.DBStringN) & ",InvitedbyRoleID=" & InvitedByRoleID.RoleID & ",CounsellorRoleID=" & CounsellorRoleID.RoleID & ",FollowupRoleID=" & FollowupRoleID.RoleID & ",AssignedGroupID=" & AssignedGroupID.GroupID & ",ModifiedDate=GETDATE(), ModifiedBy=" & LoginID)
