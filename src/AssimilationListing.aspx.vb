@@ -47,6 +47,7 @@ Public Class AssimilationListing
             ExecSQLDR(sSQL, dt)
 
             If dt.Rows.Count > 0 And dtCols.Rows.Count > 0 Then
+                fpsItemDetails.Visible = True
                 Call PopulateSpread(fpsItemDetails, dtCols, dt, "Edit", sdbCols, sTmpTbl, , , , (Not Refresh))
                 fpsItemDetails.ActiveSheetView.DefaultRowHeight = 45
                 fpsItemDetails.ActiveSheetView.RowHeader.Visible = False
@@ -58,7 +59,7 @@ Public Class AssimilationListing
         End If
 
         If Len(strAlert) > 0 Then
-            ClientScript.RegisterClientScriptBlock(Page.GetType, "Err", "ajaxError(" & Replace(Replace(strAlert, "\", "\\"), "'", "\'") & ");", True)
+            ClientScript.RegisterClientScriptBlock(Page.GetType, "Err", "ajaxError('" & Replace(Replace(strAlert, "\", "\\"), "'", "\'") & "');", True)
         End If
     End Sub
 
