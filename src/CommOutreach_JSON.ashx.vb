@@ -26,7 +26,7 @@ Public Class CommOutreach_JSON
         ' Used when the data field is not in Request.Form.
         If JSONString Is Nothing Then JSONString = GetPOSTParams_IECrossDomain_BugFix(context.Request).Item("data")
         JSONObj = JR.Read(JSONString)		'read the json string passed
-        ModuleLog("iEventAttendance.CommOutreach_JSON.ProcessRequest (" & context.Request.Params("Action") & "): " & JSONString)
+        ModuleLog("iEventAttendance.CommOutreach_JSON.ProcessRequest (" & context.Request.Params("Action") & "): " & Len(JSONString) & " chars")
         ' JSONObj is late-bound, so if the ID or AccessKey member is missing, the error goes
         ' to EH.
         VolID = JSONObj.ID : VolKey = JSONObj.AccessKey		'get key DB's
