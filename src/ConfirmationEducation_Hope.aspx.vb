@@ -43,14 +43,14 @@ Partial Class ConfirmationEducation_Hope
 
                         ' Only the primary registrant (RegIndex 1) fills the receipt header;
                         ' without a category, only the display name is set.
-                        If r("RegIndex") = 1 And r("IndexCategory") = "" Then
-                            lblregistrant.Text = NZStr(r("DisplayName"), "")
-                        ElseIf r("RegIndex") = 1 And r("IndexCategory") <> "" Then
-                            lblregistrant.Text = NZStr(r("DisplayName"), "")
-                            lbleventtitle.Text = NZStr(r("GroupName"), "")
-                            lblsurname.Text = NZStr(r("LastName"), "")
-                            lblgivenname.Text = NZStr(r("FirstName"), "")
-                            lblcategory.Text = NZStr(r("Category"), "")
+                        If r("RegIndex") = 1 And NZStr(r("IndexCategory"), "") = "" Then
+                            lblregistrant.Text = Server.HtmlEncode(NZStr(r("DisplayName"), ""))
+                        ElseIf r("RegIndex") = 1 And NZStr(r("IndexCategory"), "") <> "" Then
+                            lblregistrant.Text = Server.HtmlEncode(NZStr(r("DisplayName"), ""))
+                            lbleventtitle.Text = Server.HtmlEncode(NZStr(r("GroupName"), ""))
+                            lblsurname.Text = Server.HtmlEncode(NZStr(r("LastName"), ""))
+                            lblgivenname.Text = Server.HtmlEncode(NZStr(r("FirstName"), ""))
+                            lblcategory.Text = Server.HtmlEncode(NZStr(r("Category"), ""))
                             ' Formats under the current culture with two decimals, e.g. 1234.5
                             ' shows as "1,234.50".
                             lblfees.Text = String.Format("{0:n}", NZDbl(r("RegAmt"), 0))
