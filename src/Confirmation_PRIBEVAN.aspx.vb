@@ -119,9 +119,9 @@ Public Class Confirmation_PRIBEVAN
                             ' includes GrpInfo.
                             If latestGrpIndex = 1 Then
                                 groupingHTML.Append("<table style=""width:100%;margin-bottom:20px;"">")
-                                ' With -1 as the digits argument, FormatCurrency uses the regional
-                                ' setting for the number of decimals and the currency format.
-                                groupingHTML.Append("<thead><tr><th colspan=""8"" style=""text-align:left;"">Group " & NZStr(dr.Item("GrpIndex"), "") & " (Total Cost = S$" & FormatCurrency(dr.Item("RegAmt"), -1) & ") (" & Server.HtmlEncode(NZStr(dr.Item("GrpInfo"), "")) & ")</th></tr>")
+                                ' With -1 as the digits argument, FormatNumber uses the regional
+                                ' setting for the number of decimals and the number format.
+                                groupingHTML.Append("<thead><tr><th colspan=""8"" style=""text-align:left;"">Group " & NZStr(dr.Item("GrpIndex"), "") & " (Total Cost = S$" & FormatNumber(dr.Item("RegAmt"), -1) & ") (" & Server.HtmlEncode(NZStr(dr.Item("GrpInfo"), "")) & ")</th></tr>")
                                 groupingHTML.Append("<tr><th rowspan=""2"" style=""text-align:center;"">Full Name</th><th rowspan=""2"" style=""text-align:center;"">NRIC</th><th colspan=""2"" style=""text-align:center;"">Passport</th><th rowspan=""2"" style=""text-align:center;"">T-Shirt</th><th colspan=""2"" style=""text-align:center;"">Transportation</th><th rowspan=""2"" style=""text-align:center;"">Car Park</th></tr>")
                                 groupingHTML.Append("<tr><th style=""text-align:center;"">Number</th><th style=""text-align:center;"">Expiry</th><th style=""text-align:center;"">To Venue</th><th style=""text-align:center;"">From Venue</th></tr>")
                                 groupingHTML.Append("</thead><tbody>")
@@ -151,7 +151,7 @@ Public Class Confirmation_PRIBEVAN
                                 ' so tables never nest.
                                 groupingHTML.Append("</tbody></table>")
                                 groupingHTML.Append("<table style=""width:100%;margin-bottom:20px;"">")
-                                groupingHTML.Append("<thead><tr><th colspan=""8"" style=""text-align:left;"">Group " & NZStr(dr.Item("GrpIndex"), "") & " (Total Cost = S$" & FormatCurrency(dr.Item("RegAmt"), -1) & ")</th></tr>")
+                                groupingHTML.Append("<thead><tr><th colspan=""8"" style=""text-align:left;"">Group " & NZStr(dr.Item("GrpIndex"), "") & " (Total Cost = S$" & FormatNumber(dr.Item("RegAmt"), -1) & ")</th></tr>")
                                 groupingHTML.Append("<tr><th rowspan=""2"" style=""text-align:center;"">Full Name</th><th rowspan=""2"" style=""text-align:center;"">NRIC</th><th colspan=""2"" style=""text-align:center;"">Passport</th><th rowspan=""2"" style=""text-align:center;"">T-Shirt</th><th colspan=""2"" style=""text-align:center;"">Transportation</th><th rowspan=""2"" style=""text-align:center;"">Car Park</th></tr>")
                                 groupingHTML.Append("<tr><th style=""text-align:center;"">Number</th><th style=""text-align:center;"">Expiry</th><th style=""text-align:center;"">To Venue</th><th style=""text-align:center;"">From Venue</th></tr>")
                                 groupingHTML.Append("</thead><tbody>")
