@@ -75,7 +75,7 @@ Public Class Confirmation_SYTEVIO_
                         dblTotalAmt += NZDbl(dr("SumRegAmt"), 0)
 
                         If NZStr(dr("FieldName"), "") = "RoomType" And Not NZStr(dr("FieldVal"), "") = "" Then
-                            sMsgBody.Append("<table style=""width:100%;margin-bottom:20px;"">")
+                            sMsgBody.Append("<table style=""width:100%;margin-bottom:20px;""><thead>")
                             sMsgBody.Append("<tr><th rowspan=""2"" style=""text-align:center; width:150px;"">Full Name</th><th rowspan=""2"" style=""text-align:center;"">Mobile</th><th colspan=""2"" style=""text-align:center;"">Passport</th><th colspan=""2"" style=""text-align:center;"">Transportation</th><th rowspan=""2"" style=""text-align:center;"">Category</th><th rowspan=""2"" style=""text-align:center;"">Amount</th></tr>")
                             sMsgBody.Append("<tr><th style=""text-align:center;"">Number</th><th style=""text-align:center;"">Expiry</th><th style=""text-align:center;"">To Venue</th><th style=""text-align:center;"">From Venue</th></tr>")
                             sMsgBody.Append("</thead><tbody>")
@@ -97,9 +97,9 @@ Public Class Confirmation_SYTEVIO_
                                 sMsgBody.Append("<img src='http://portal.example/stg/styles/images/ui/cross-26.png' style='height:20px;width:20px;' />")
                             End If
                             sMsgBody.Append("</td><td style=""text-align:center;"">" & NZStr(dr("Category"), "") & "</td><td style=""text-align:center;"">$" & NZDbl(dr("SumRegAmt"), 0) & "</td></tr>")
+                            sMsgBody.Append("</tbody></table>")
                         End If
                     Next
-                    sMsgBody.Append("</tbody></table>")
                 End If
             End If
             Me.regid1.Text = RegID
