@@ -29,11 +29,11 @@ Public Class CourseRegAck
                 dRemainder = CDbl(dtPayDet.Rows(0)("Remainder"))
                 For Each drRow As System.Data.DataRow In dtPayDet.Rows
                     sbRegDetails.Append("<tr>")
-                    sbRegDetails.Append("<td style=""text-align:center;"">" & NZStr(drRow.Item("PayType"), "") & "</td>")
-                    sbRegDetails.Append("<td style=""text-align:center;"">" & NZStr(drRow.Item("PayDetails2"), "") & "</td>")
+                    sbRegDetails.Append("<td style=""text-align:center;"">" & Server.HtmlEncode(NZStr(drRow.Item("PayType"), "")) & "</td>")
+                    sbRegDetails.Append("<td style=""text-align:center;"">" & Server.HtmlEncode(NZStr(drRow.Item("PayDetails2"), "")) & "</td>")
                     sbRegDetails.Append("<td style=""text-align:center;""> SGD $ " & String.Format("{0:n}", drRow.Item("PaidAmt")) & "</td>")
                     sbRegDetails.Append("<td style=""text-align:center;"">" & Format(NZDate(drRow.Item("RecDate"), Now), "dd-MMM-yyyy HH:mm") & "</td>")
-                    sbRegDetails.Append("<td style=""text-align:center;"">" & NZStr(drRow.Item("DisplayName"), "") & "</td>")
+                    sbRegDetails.Append("<td style=""text-align:center;"">" & Server.HtmlEncode(NZStr(drRow.Item("DisplayName"), "")) & "</td>")
                     sbRegDetails.Append("</tr>")
                 Next
                 sbRegDetails.Append("</table>")
@@ -67,15 +67,16 @@ Public Class CourseRegAck
                         iTotalPax = iTotalPax + 1
                         dSumGroupTotal = dSumGroupTotal + NZDbl(drRegRow.Item("SumRegAmt"), 0)
                         If NZStr(drRegRow.Item("FieldName"), "") = "Course" And NZStr(drRegRow.Item("FieldVal"), "") <> "" Then
-                            sbGroupingList.Append("<table style=""width:100%;margin-bottom:20px;"">")
+                            If sbGroupingList.Length > 0 Then sbGroupingList.Append("</tbody></table>")
+                            sbGroupingList.Append("<table style=""width:100%;margin-bottom:20px;""><thead>")
                             sbGroupingList.Append("<tr><th style=""text-align:center; width:150px;"">Full Name</th><th style=""text-align:center;"">Mobile</th><th style=""text-align:center;"">NRIC/FIN</th><th style=""text-align:center;"">Category</th><th style=""text-align:center;"">Amount</th></tr>")
                             sbGroupingList.Append("</thead><tbody>")
                             sbGroupingList.Append("<tr><td style=""text-align:center;"">" & Server.HtmlEncode(NZStr(drRegRow.Item("LastName"), "")) & " " & Server.HtmlEncode(NZStr(drRegRow.Item("FirstName"), "")) & "</td><td style=""text-align:center;"">" & Server.HtmlEncode(NZStr(drRegRow.Item("Mobile"), "")) & "</td><td style=""text-align:center;"">" & Server.HtmlEncode(NZStr(drRegRow.Item("EntityKey"), "")) & "</td>")
-                            sbGroupingList.Append("</td><td style=""text-align:center;"">" & Server.HtmlEncode(NZStr(drRegRow.Item("Category"), "")) & "</td><td style=""text-align:center;"">$" & NZDbl(drRegRow.Item("SumRegAmt"), 0) & "</td></tr>")
+                            sbGroupingList.Append("<td style=""text-align:center;"">" & Server.HtmlEncode(NZStr(drRegRow.Item("Category"), "")) & "</td><td style=""text-align:center;"">$" & NZDbl(drRegRow.Item("SumRegAmt"), 0) & "</td></tr>")
 
                         End If
                     Next
-                    sbGroupingList.Append("</tbody></table>")
+                    If sbGroupingList.Length > 0 Then sbGroupingList.Append("</tbody></table>")
                 End If
             End If
 
