@@ -37,11 +37,11 @@ Public Class CourseRegCfm
 
                 For Each col As DataRow In DT.Rows
                     payInfo.Append("<tr>")
-                    payInfo.Append("<td style=""text-align:center;"">" & NZStr(col.Item("PayType"), "") & "</td>")
-                    payInfo.Append("<td style=""text-align:center;"">" & NZStr(col.Item("PayDetails2"), "") & "</td>")
+                    payInfo.Append("<td style=""text-align:center;"">" & Server.HtmlEncode(NZStr(col.Item("PayType"), "")) & "</td>")
+                    payInfo.Append("<td style=""text-align:center;"">" & Server.HtmlEncode(NZStr(col.Item("PayDetails2"), "")) & "</td>")
                     payInfo.Append("<td style=""text-align:center;""> SGD $ " & String.Format("{0:n}", col.Item("PaidAmt")) & "</td>")
                     payInfo.Append("<td style=""text-align:center;"">" & Format(NZDate(col.Item("RecDate"), Now()), "dd-MMM-yyyy HH:mm") & "</td>")
-                    payInfo.Append("<td style=""text-align:center;"">" & NZStr(col.Item("DisplayName"), "") & "</td>")
+                    payInfo.Append("<td style=""text-align:center;"">" & Server.HtmlEncode(NZStr(col.Item("DisplayName"), "")) & "</td>")
                     payInfo.Append("</tr>")
                 Next
                 payInfo.Append("</table>")
@@ -66,28 +66,28 @@ Public Class CourseRegCfm
                         If row.Item("RegIndex") = 1 Then 'Only for the main registrant only
                             EvtGID = NZInt(row.Item("EventGID"), 0)
                             Email = NZStr(row.Item("Email1"), "")
-                            Me.mainfirstname1.Text = "<strong>" & NZStr(row.Item("FirstName"), "") & " " & NZStr(row.Item("LastName"), "") & "</strong>,"
-                            Me.mainfirstname2.Text = "<strong>" & NZStr(row.Item("FirstName"), "") & " " & NZStr(row.Item("LastName"), "") & "</strong>"
+                            Me.mainfirstname1.Text = "<strong>" & Server.HtmlEncode(NZStr(row.Item("FirstName"), "") & " " & NZStr(row.Item("LastName"), "")) & "</strong>,"
+                            Me.mainfirstname2.Text = "<strong>" & Server.HtmlEncode(NZStr(row.Item("FirstName"), "") & " " & NZStr(row.Item("LastName"), "")) & "</strong>"
                             If Not String.IsNullOrEmpty(NZStr(row.Item("Mobile"), "")) Then
-                                Me.maincontactno1.Text = NZStr(row.Item("Mobile"), "")
+                                Me.maincontactno1.Text = Server.HtmlEncode(NZStr(row.Item("Mobile"), ""))
                             Else
-                                Me.maincontactno1.Text = NZStr(row.Item("Tel1"), "")
+                                Me.maincontactno1.Text = Server.HtmlEncode(NZStr(row.Item("Tel1"), ""))
                             End If
-                            Me.eventname1.Text = NZStr(row.Item("GroupName"), "")
-                            Me.eventname2.Text = NZStr(row.Item("GroupName"), "")
-                            Me.eventname3.Text = NZStr(row.Item("GroupName"), "")
+                            Me.eventname1.Text = Server.HtmlEncode(NZStr(row.Item("GroupName"), ""))
+                            Me.eventname2.Text = Server.HtmlEncode(NZStr(row.Item("GroupName"), ""))
+                            Me.eventname3.Text = Server.HtmlEncode(NZStr(row.Item("GroupName"), ""))
                         End If
                         totpax = totpax + 1
                         TotalRegAmt = TotalRegAmt + NZDbl(row.Item("SumRegAmt"), 0)
                         If NZStr(row.Item("FieldName"), "") = "Course" And NZStr(row.Item("FieldVal"), "") <> "" Then
-                            groupHtml.Append("<table style=""width:100%;margin-bottom:20px;"">")
+                            groupHtml.Append("<table style=""width:100%;margin-bottom:20px;""><thead>")
                             groupHtml.Append("<tr><th style=""text-align:center; width:150px;"">Full Name</th><th style=""text-align:center;"">Mobile</th><th style=""text-align:center;"">NRIC/FIN</th><th style=""text-align:center;"">Category</th><th style=""text-align:center;"">Amount</th></tr>")
                             groupHtml.Append("</thead><tbody>")
-                            groupHtml.Append("<tr><td style=""text-align:center;"">" & NZStr(row.Item("LastName"), "") & " " & NZStr(row.Item("FirstName"), "") & "</td><td style=""text-align:center;"">" & NZStr(row.Item("Mobile"), "") & "</td><td style=""text-align:center;"">" & NZStr(row.Item("EntityKey"), "") & "</td>")
-                            groupHtml.Append("</td><td style=""text-align:center;"">" & NZStr(row.Item("Category"), "") & "</td><td style=""text-align:center;"">$" & NZDbl(row.Item("SumRegAmt"), 0) & "</td></tr>")
+                            groupHtml.Append("<tr><td style=""text-align:center;"">" & Server.HtmlEncode(NZStr(row.Item("LastName"), "") & " " & NZStr(row.Item("FirstName"), "")) & "</td><td style=""text-align:center;"">" & Server.HtmlEncode(NZStr(row.Item("Mobile"), "")) & "</td><td style=""text-align:center;"">" & Server.HtmlEncode(NZStr(row.Item("EntityKey"), "")) & "</td>")
+                            groupHtml.Append("<td style=""text-align:center;"">" & Server.HtmlEncode(NZStr(row.Item("Category"), "")) & "</td><td style=""text-align:center;"">$" & NZDbl(row.Item("SumRegAmt"), 0) & "</td></tr>")
+                            groupHtml.Append("</tbody></table>")
                         End If
                     Next
-                    groupHtml.Append("</tbody></table>")
                     groupinglist.Text = groupHtml.ToString()
                 End If
             End If
