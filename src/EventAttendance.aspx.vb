@@ -635,7 +635,7 @@ Completed:
 			Dim strNewActivityDate As String = Format(Me.dtFrom.SelectedDate, "d MMM yyyy HH:mm")
 			Dim strNewActivityEndDate As String = Format(Me.dtTo.SelectedDate, "d MMM yyyy HH:mm")
 
-			rlbtnIntegrationGuest.URL = "../ImpressionCard/ImpressionCard.aspx?GID=" & GroupID & "&CID=" & ContactID & "&EN=" & EncodeJsString(GetSubject) & "&ED=" & System.Web.HttpUtility.UrlEncode(strNewActivityDate) & "&EDT=" & System.Web.HttpUtility.UrlEncode(strNewActivityEndDate)
+			rlbtnIntegrationGuest.URL = "../ImpressionCard/ImpressionCard.aspx?GID=" & GroupID & "&CID=" & ContactID & "&EN=" & System.Web.HttpUtility.UrlEncode(GetSubject) & "&ED=" & System.Web.HttpUtility.UrlEncode(strNewActivityDate) & "&EDT=" & System.Web.HttpUtility.UrlEncode(strNewActivityEndDate)
 			dgIG.Columns(dgIG.Columns.Count - 1).Visible = True
 			dgIGNew.Columns(dgIGNew.Columns.Count - 1).Visible = True
 		Else
@@ -684,9 +684,13 @@ Completed:
 
 		btnSave.Width = 80
 		If btnSave.Enabled = True And Attendance2.CanSaveAttendance(IGWebAppSecure.Main.GetCurrentLoginID, dtFrom.SelectedDate) = False Then
+			ViewState("SaveText") = btnSave.Text
 			btnSave.Text = "Cannot save events that are too long ago"
 			btnSave.Width = 200
 			btnSave.Enabled = False
+		ElseIf btnSave.Enabled = False AndAlso ViewState("SaveText") IsNot Nothing AndAlso Attendance2.CanSaveAttendance(IGWebAppSecure.Main.GetCurrentLoginID, dtFrom.SelectedDate) Then
+			btnSave.Text = CStr(ViewState("SaveText"))
+			btnSave.Enabled = True
 		End If
 
 		If Len(GetSubject) > 0 And dtFrom.IsEmpty = False Then
