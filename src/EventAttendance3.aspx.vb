@@ -569,7 +569,7 @@ ErrHandler:
         If rlbtnIntegrationGuest.Visible Then
             Dim EventDate As String = Format$(dtFrom.SelectedDate, "d MMM yyyy HH:mm")
             Dim EventDateTo As String = Format$(dtTo.SelectedDate, "d MMM yyyy HH:mm")
-            rlbtnIntegrationGuest.URL = "../ImpressionCard/ImpressionCard.aspx?GID=" & GroupID & "&CID=" & ContactID & "&EN=" & EncodeJsString(GetSubject()) & "&ED=" & HttpUtility.UrlEncode(EventDate) & "&EDT=" & HttpUtility.UrlEncode(EventDateTo)
+            rlbtnIntegrationGuest.URL = "../ImpressionCard/ImpressionCard.aspx?GID=" & GroupID & "&CID=" & ContactID & "&EN=" & HttpUtility.UrlEncode(GetSubject()) & "&ED=" & HttpUtility.UrlEncode(EventDate) & "&EDT=" & HttpUtility.UrlEncode(EventDateTo)
             ' The last column of both guest grids is shown only while the integration guest link
             ' is available.
             dgIG.Columns(dgIG.Columns.Count - 1).Visible = True
@@ -620,9 +620,13 @@ ErrHandler:
         ' Whether a start date is too far in the past is decided per login by CanSaveAttendance,
         ' and is rechecked whenever the date changes.
         If btnSave.Enabled = True And Attendance2.CanSaveAttendance(GetCurrentLoginID(), dtFrom.SelectedDate) = False Then
+            ViewState("SaveText") = btnSave.Text
             btnSave.Text = "Cannot save events that are too long ago"
             btnSave.Width = 200
             btnSave.Enabled = False
+        ElseIf btnSave.Enabled = False AndAlso ViewState("SaveText") IsNot Nothing AndAlso Attendance2.CanSaveAttendance(GetCurrentLoginID(), dtFrom.SelectedDate) Then
+            btnSave.Text = CStr(ViewState("SaveText"))
+            btnSave.Enabled = True
         End If
 
         If Len(GetSubject()) > 0 And dtFrom.IsEmpty = False Then
