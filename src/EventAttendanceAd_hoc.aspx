@@ -7,11 +7,11 @@
 <asp:ScriptManager ID="ScriptManager1" runat="server" />
 View <asp:DropDownList ID="ddlViewType" runat="server" AutoPostBack="true"><asp:ListItem>Group</asp:ListItem><asp:ListItem>Stat Type</asp:ListItem></asp:DropDownList>
 <asp:DropDownList ID="ddlStatType" runat="server" DataTextField="StatType" DataValueField="StatType" Visible="false" />
-Group <asp:DropDownList ID="ddlGroup" runat="server" DataTextField="GroupName" DataValueField="GroupName" />
+Group <asp:DropDownList ID="ddlGroup" runat="server" DataTextField="GroupName" DataValueField="GroupID" />
 Year <asp:DropDownList ID="ddlyear" runat="server" AutoPostBack="true" />
 From <asp:DropDownList ID="ddlFromDate" runat="server" />
 To <asp:DropDownList ID="ddlToDate" runat="server" />
-<asp:DropDownList ID="ddlLifeGroup" runat="server" DataTextField="GroupName" DataValueField="GroupName" Visible="false" />
+<asp:DropDownList ID="ddlLifeGroup" runat="server" DataTextField="GroupName" DataValueField="GroupID" Visible="false" />
 <asp:Button ID="btnAdd" runat="server" Text="Add" Visible="false" />
 <asp:Button ID="btnGen" runat="server" Text="Generate report" />
 <asp:CheckBox ID="ddlMB" runat="server" Text="MB" />

@@ -22,12 +22,12 @@ Public Class EventAttendanceAd_hoc
                 ddlStatType.DataSource = dt : ddlStatType.DataBind()
             End If
             dt = Nothing
-            sql = "SELECT DISTINCT G.GroupName FROM tblCtcRoleGDA GDA INNER JOIN tblCtcGroups G ON GDA.GroupID=G.GroupID INNER JOIN tblCtcPersons P ON GDA.PersonID=P.PersonID WHERE P.LoginID = " & CStr(GetCurrentLoginID()) & " ORDER BY G.GroupName"
+            sql = "SELECT DISTINCT G.GroupID, G.GroupName FROM tblCtcRoleGDA GDA INNER JOIN tblCtcGroups G ON GDA.GroupID=G.GroupID INNER JOIN tblCtcPersons P ON GDA.PersonID=P.PersonID WHERE P.LoginID = " & CStr(GetCurrentLoginID()) & " ORDER BY G.GroupName"
             If modData.ExecSQLDR(sql, dt, 240, False, "") > 0 Then
                 ddlGroup.DataSource = dt : ddlGroup.DataBind()
             End If
             dt = Nothing
-            sql = "SELECT DISTINCT G.GroupName FROM tblCtcRoleGDA GDA INNER JOIN tblCtcGroups G ON GDA.GroupID=G.GroupID INNER JOIN tblCtcPersons P ON GDA.PersonID=P.PersonID WHERE G.GroupType = 'Life Group' AND P.LoginID = " & CStr(GetCurrentLoginID()) & " ORDER BY G.GroupName"
+            sql = "SELECT DISTINCT G.GroupID, G.GroupName FROM tblCtcRoleGDA GDA INNER JOIN tblCtcGroups G ON GDA.GroupID=G.GroupID INNER JOIN tblCtcPersons P ON GDA.PersonID=P.PersonID WHERE G.GroupType = 'Life Group' AND P.LoginID = " & CStr(GetCurrentLoginID()) & " ORDER BY G.GroupName"
             If modData.ExecSQLDR(sql, dt, 240, False, "") > 0 Then
                 ddlLifeGroup.DataSource = dt : ddlLifeGroup.DataBind()
             End If
@@ -41,11 +41,15 @@ Public Class EventAttendanceAd_hoc
         Dim RGParamList = ""
         Dim ErrMsg As String = ""
         iframeRI = BizCubeMain.PrintMain.CrytalReport_Request(RIReportId, outputFormat, RGParamList, ErrMsg)
+        If Not String.IsNullOrEmpty(ErrMsg) Then
+            Page.ClientScript.RegisterStartupScript(Me.GetType(), "RptErr", "alert('" & System.Web.HttpUtility.JavaScriptStringEncode(ErrMsg) & "');", True)
+            Exit Sub
+        End If
         iframeRI += "&@ParentGroupID=" & GroupID
-        iframeRI += "&@StatType=" & ddlStatType.SelectedValue
+        iframeRI += "&@StatType=" & System.Web.HttpUtility.UrlEncode(ddlStatType.SelectedValue)
         iframeRI += "&@GroupID=" & ddlGroup.SelectedValue
         iframeRI += "&@StartDate=" & System.Web.HttpUtility.UrlEncode(Format(CDate(ddlFromDate.SelectedValue), "d MMM yyyy"))
-        iframeRI += "&@StartDat_DT=" & "dt"
+        iframeRI += "&@StartDate_DT=" & "dt"
         iframeRI += "&@EndDate=" & System.Web.HttpUtility.UrlEncode(Format(CDate(ddlToDate.SelectedValue), "d MMM yyyy"))
         iframeRI += "&@EndDate_DT=" & "dt"
         iframeRI += "&@LifeGroupID=" & ddlLifeGroup.SelectedValue

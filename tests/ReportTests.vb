@@ -119,9 +119,10 @@ Public Class ReportTests
         Dim Year = Date.Now.Year
         Dim Sunday = New Date(Year, 1, 1).AddDays((7 - New Date(Year, 1, 1).DayOfWeek) Mod 7).ToString("d MMM yyyy")
         Dim Report = View(Generate("EventAttendanceAd_hoc.aspx?GroupID=" & GroupID, New Dictionary(Of String, String) From {
-            {"ddlViewType", "Group"}, {"ddlGroup", GroupName}, {"ddlyear", CStr(Year)}, {"ddlFromDate", Sunday}, {"ddlToDate", Sunday}}))
-        Assert.Contains("@GroupID = " & GroupName, Report)
+            {"ddlViewType", "Group"}, {"ddlGroup", CStr(GroupID)}, {"ddlyear", CStr(Year)}, {"ddlFromDate", Sunday}, {"ddlToDate", Sunday}}))
+        Assert.Contains("@GroupID = " & GroupID & "<", Report)
         Assert.Contains("@StartDate = " & Sunday, Report)
+        Assert.Contains("@StartDate_DT = dt", Report)
         Page = User.PostBack("EventAttendanceAd_hoc.aspx?GroupID=" & GroupID, New Dictionary(Of String, String) From {
             {"__EVENTTARGET", "ddlViewType"}, {"ddlViewType", "Stat Type"}, {"ddlyear", CStr(Year)}}).Content.ReadAsStringAsync().Result
         Assert.Contains(">Worship</option>", Page)
