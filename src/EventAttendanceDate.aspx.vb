@@ -61,12 +61,12 @@ Public Class EventAttendanceDate
 
             Dim tDate As Date = "1 Jan 1950"
 
-            If dtFrom.SelectedDate > tDate = False Then
+            If Not (dtFrom.SelectedDate > tDate).GetValueOrDefault() Then
                 lblError.Text = "Event From date & time is required and has to be after 1 Jan 1950. "
                 Exit Sub
             End If
 
-            If dtTo.SelectedDate > tDate = False Then
+            If Not (dtTo.SelectedDate > tDate).GetValueOrDefault() Then
                 lblError.Text = "Event To date & time is required and has to be after 1 Jan 1950. "
                 Exit Sub
             End If
@@ -146,12 +146,12 @@ Public Class EventAttendanceDate2
 
             Dim tDate As Date = "1 Jan 1950"
 
-            If dtFrom.SelectedDate > tDate = False Then
+            If Not (dtFrom.SelectedDate > tDate).GetValueOrDefault() Then
                 lblError.Text = "Event From date & time is required and has to be after 1 Jan 1950. "
                 Exit Sub
             End If
 
-            If dtTo.SelectedDate > tDate = False Then
+            If Not (dtTo.SelectedDate > tDate).GetValueOrDefault() Then
                 lblError.Text = "Event To date & time is required and has to be after 1 Jan 1950. "
                 Exit Sub
             End If
