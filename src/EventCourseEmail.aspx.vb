@@ -97,7 +97,7 @@ Partial Class EventCourseEmail
                     ' positive; otherwise the stored URL counts as an external address.
                     If rtaEdit.InfoID > 0 And rtaEdit.FileID > 0 Then
                         rbnKBURL.Checked = True
-                        txtKBURL.Text = Regex.Replace(NZStr(.Item("URL"), ""), Regex.Escape("&extAcc=\d"), "&extAcc=0")
+                        txtKBURL.Text = Regex.Replace(NZStr(.Item("URL"), ""), "&extAcc=\d", "&extAcc=0")
                     Else
                         rbnExURL.Checked = True
                         txtUrlMsg.Text = NZStr(.Item("URL"), "")
@@ -187,6 +187,7 @@ Partial Class EventCourseEmail
 
         Catch ex As Exception
             ModuleLog("test send clicked " & ex.Message, modLogging.SeverityLvl.DebugInfo, False, False)
+            lblError.Text &= "The test message could not be sent." & "<br>"
             Exit Sub
         End Try
     End Sub
@@ -298,7 +299,7 @@ Partial Class EventCourseEmail
     Private Function RepopulateTargetCount() As Integer
         ' This count can differ from the rows InsertContactInfo inserts, which is why the stored
         ' count is recomputed after the insert.
-        Dim strSql As String = "SELECT DISTINCT COUNT(RT.RoleID) FROM tblCtcGroupRoles GR LEFT JOIN tblCtcRoleTags RT ON GR.TagName=RT.TagName LEFT JOIN vwCtcPRoles PR ON RT.RoleID=PR.RoleID WHERE GR.GroupID=" & SQLQuotes(GroupID, DBType.DBNumeric) & "  " & GetTagNames()
+        Dim strSql As String = "SELECT COUNT(DISTINCT RT.RoleID) FROM tblCtcGroupRoles GR LEFT JOIN tblCtcRoleTags RT ON GR.TagName=RT.TagName LEFT JOIN vwCtcPRoles PR ON RT.RoleID=PR.RoleID WHERE GR.GroupID=" & SQLQuotes(GroupID, DBType.DBNumeric) & "  " & GetTagNames()
         Dim iCnt As Integer = NZInt(ExecSQLScalar(strSql), 0)
         lblSL.Text = NZStr(CStr(iCnt), "")
 
