@@ -60,7 +60,7 @@ Partial Public Class EventCourseSMS
     End Sub
 
     Private Function RepopulateTargetCount() As Integer
-        Dim sSQL As String = "SELECT DISTINCT COUNT(RT.RoleID) FROM tblCtcGroupRoles GR " & _
+        Dim sSQL As String = "SELECT COUNT(DISTINCT PR.RoleID) FROM tblCtcGroupRoles GR " & _
                              "LEFT JOIN tblCtcRoleTags RT ON GR.TagName=RT.TagName " & _
                              "LEFT JOIN vwCtcPRoles PR ON RT.RoleID=PR.RoleID " & _
                              "WHERE GR.GroupID=" & SQLQuotes(GroupID, DBType.DBNumeric) & "  " & GetTagNames()
@@ -176,6 +176,7 @@ Partial Public Class EventCourseSMS
     End Sub
 
     Private Sub btnTestSend_Click(sender As Object, e As EventArgs) Handles btnTestSend.Click
+        Dim oPrevCID As Object = ViewState("CID")
         Try
 
             If Len(txtTestSend.Text) = 0 Then
@@ -202,6 +203,8 @@ Partial Public Class EventCourseSMS
             End If
         Catch ex As Exception
             ModuleLog("test send clicked " & ex.Message, SeverityLvl.DebugInfo)
+            ViewState("CID") = oPrevCID
+            lblError.Text &= "Unable to send the test message.<br>"
         End Try
 
     End Sub
