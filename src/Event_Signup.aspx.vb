@@ -102,6 +102,7 @@ ErrHandler:
         Exit Sub
 ErrHandler:
         ModuleLog("EventSignup.aspx Err " & Err.Number & ": " & Err.Description, SeverityLvl.ErrorNotifyUrgent, False, False)
+        ClientScript.RegisterClientScriptBlock(Page.GetType(), "SaveErr", "alert('" & "Error on save - please try again and check with your administrator if this persists." & "')", True)
     End Sub
 
 
