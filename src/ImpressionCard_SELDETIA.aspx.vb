@@ -263,6 +263,7 @@ L0:
 
         MS_OthersTxt.Text = ""
         Select Case LCase(Status)
+            Case ""
             Case "single" : MS_Single.Checked = True
             Case "married" : MS_Married.Checked = True
             Case "divorced" : MS_Divorced.Checked = True
@@ -494,6 +495,7 @@ L0:
 
             If RoleID <= 0 Then
                 RoleID = iContact.iContact.CreatePersonRoleContact3(NZStr(rblTitle.SelectedValue), FirstName.Text, MiddleName.Text, LastName.Text, Nothing, FullName, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, "Default", Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, lblError.Text, iContact.iContact.PersonRoleContactReturn.RoleId)
+                If RoleID > 0 Then ViewState("RoleID") = RoleID
             End If
 
             PersonID = NZInt(ExecSQLScalar("SELECT PersonID FROM tblCtcRoles WHERE RoleID=" & RoleID))
