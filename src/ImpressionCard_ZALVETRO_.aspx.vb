@@ -327,6 +327,7 @@ L0:
         Dim MaritalStatus As String = modData.NZStr(modData.ExecSQLScalar("SELECT TOP 1 FieldData FROM tblCtcRoleData WHERE FieldName='Profile\Marital Status' AND RoleID=" & RoleID, 240, False, ""), "")
         MS_OthersTxt.Text = ""
         Select Case LCase(MaritalStatus)
+            Case ""
             Case "single"
                 MS_Single.Checked = True
             Case "married"
@@ -562,6 +563,7 @@ L0:
                 Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, _
                 Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, _
                 lblError.Text, iContact.iContact.PersonRoleContactReturn.ReturnRoleID), 0)
+            ViewState("RoleID") = RoleID
         End If
         sSQL = "SELECT PersonID FROM tblCtcRoles WHERE RoleID=" & RoleID
         nContactPersonID = modData.NZInt(modData.ExecSQLScalar(sSQL, 240, False, ""), 0)
