@@ -52,6 +52,10 @@ Partial Public Class JSON
                 "WHERE ASM.RefAttContactID=" & RefAttContactID
 
         ExecSQLDR(SQL, tblSetup)
+        If tblSetup.Rows.Count = 0 Then
+            SendJSON(ResultCodes.UnknownError, "Attendance setup not found")
+            Exit Sub
+        End If
         RefRow = tblSetup.Rows(0)
 
         If NZInt(RefRow("AttAdmin"), 0) Then
