@@ -214,6 +214,7 @@ Partial Public Class JSON
 
         tmpMainEmail = GetProperty(Data, "MainEmail", True)
         If Len(tmpMainEmail) = 0 Then
+            SendJSON(ResultCodes.MandatoryInformationMissing, "Main email is required.", "", False, True)
             Exit Sub
         End If
 
@@ -232,6 +233,8 @@ Partial Public Class JSON
         rsSQL = "DECLARE @RetMsg nvarchar(500), @ContactID integer, @ContactInfoID integer; INSERT INTO tblCtcContact (ContactPerson,TargetDate,FromAddress,[Subject],[Message],URL,Medium,RecCount,Direction,BCCAddress,OStatus,CreatedDate,ModifiedDate,LastContactedOn) VALUES (" & tmpAssignedCID & ",GETDATE()," & SQLQuotes(tmpFromAddress, DBType.DBStringN) & "," & SQLQuotes(tmpSubject, DBType.DBStringN) & ",''," & SQLQuotes(tmpURL, DBType.DBStringN) & ",'Email',1,'O','','P',GETDATE(),GETDATE(),GETDATE()); SELECT @ContactID=SCOPE_IDENTITY(); IF NOT ISNULL(@ContactID,0)>0 BEGIN SET @RetMsg='Could not create email record in tblCtcContact'; RETURN; END INSERT INTO tblCtcContactInfo (RoleID,ContactID,ContactDate,[Status],ContactedVia) VALUES (1,@ContactID,NULL,'P'," & SQLQuotes(tmpToAddress, DBType.DBStringN) & "); SELECT @ContactInfoID=SCOPE_IDENTITY(); SELECT @ContactInfoID;"
         If ExecSQLScalar(rsSQL, 240, False, "") > 0 Then
             SendJSON(ResultCodes.Success, "A confirmation email has been sent to " & tmpMainEmail & ".", "", False, True)
+        Else
+            SendJSON(ResultCodes.UnexpectedError, "Unable to send confirmation email - please check with support.", "", False, True)
         End If
     End Sub
     Private Sub GetEventSetup(ByVal Data As Object)
