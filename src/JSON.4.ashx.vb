@@ -59,7 +59,9 @@ Partial Public Class JSON
         lngRegID = NZInt(Data.RegID, 0)
         intRegIndex = NZInt(Data.RegIndex, 0)
 
+        Dim lstEdited As New List(Of String)
         For intI As Integer = 0 To UBound(Data.EditData)
+            lstEdited.Add(CStr(Data.EditData(intI).FieldName))
             Select Case Data.EditData(intI).FieldName
                 Case "GivenName"
                     strGName = NZStr(Data.EditData(intI).FieldVal, "")
@@ -170,40 +172,40 @@ Partial Public Class JSON
 
 
         strSQL = "DECLARE @EntityKeyType nvarchar(10); SELECT @EntityKeyType = dbo.fnCtc_CheckSGID (" & SQLQuotes(strNRIC, DBType.DBStringN) & "); " &
-            "UPDATE tblEvtRegIndexMain SET FirstName = " & SQLQuotes(strGName, DBType.DBStringN) & ", " &
-            "LastName = " & SQLQuotes(strFName, DBType.DBStringN) & ", " &
-            "DisplayName = " & SQLQuotes(strGName & " " & strFName, DBType.DBStringN) & ", " &
-            "Sex = " & SQLQuotes(IIf(Len(strGender) > 1, Left(strGender, 1), strGender), DBType.DBStringN) & ", " &
-            "BirthDate = " & SQLQuotes(strDateOfBirth, DBType.DBStringN) & ", " &
-            "Tel = " & SQLQuotes(strPhone, DBType.DBStringN) & ", " &
-            "Email = " & SQLQuotes(strEmail, DBType.DBStringN) & ", " &
-            "EntityKey = " & SQLQuotes(strNRIC, DBType.DBStringN) & ", " &
-            "EntityKeyType = @EntityKeyType, " &
-            "NOKName = " & SQLQuotes(strNOKName, DBType.DBStringN) & ", " &
-            "NOKContactNo = " & SQLQuotes(strNOKContact, DBType.DBStringN) & " " &
+            "UPDATE tblEvtRegIndexMain SET FirstName = " & SQLValOrCol(lstEdited.Contains("GivenName"), strGName, "FirstName") & ", " &
+            "LastName = " & SQLValOrCol(lstEdited.Contains("FamilyName"), strFName, "LastName") & ", " &
+            "DisplayName = " & SQLDisplayName(lstEdited.Contains("GivenName"), strGName, lstEdited.Contains("FamilyName"), strFName) & ", " &
+            "Sex = " & SQLValOrCol(lstEdited.Contains("Gender"), CStr(IIf(Len(strGender) > 1, Left(strGender, 1), strGender)), "Sex") & ", " &
+            "BirthDate = " & SQLValOrCol(lstEdited.Contains("DOB"), strDateOfBirth, "BirthDate") & ", " &
+            "Tel = " & SQLValOrCol(lstEdited.Contains("ContactNo") OrElse lstEdited.Contains("Tel"), strPhone, "Tel") & ", " &
+            "Email = " & SQLValOrCol(lstEdited.Contains("Email"), strEmail, "Email") & ", " &
+            "EntityKey = " & SQLValOrCol(lstEdited.Contains("NRIC"), strNRIC, "EntityKey") & ", " &
+            "EntityKeyType = " & If(lstEdited.Contains("NRIC"), "@EntityKeyType", "EntityKeyType") & ", " &
+            "NOKName = " & SQLValOrCol(lstEdited.Contains("NOKName"), strNOKName, "NOKName") & ", " &
+            "NOKContactNo = " & SQLValOrCol(lstEdited.Contains("NOKContactNo"), strNOKContact, "NOKContactNo") & " " &
             "WHERE RegID = " & lngRegID & " AND RegIndex = " & intRegIndex & "; " &
             "DECLARE @RoleID integer; " &
             "SELECT @RoleID = RoleID FROM tblEvtRegIndexMain WHERE RegID = " & lngRegID & " AND RegIndex = " & intRegIndex & "; " &
             "UPDATE tblCtcRoles SET " &
-            "Tel1 = " & SQLQuotes(strPhone, DBType.DBStringN) & ", " &
-            "Email1 = " & SQLQuotes(strEmail, DBType.DBStringN) & " " &
+            "Tel1 = " & SQLValOrCol(lstEdited.Contains("ContactNo") OrElse lstEdited.Contains("Tel"), strPhone, "Tel1") & ", " &
+            "Email1 = " & SQLValOrCol(lstEdited.Contains("Email"), strEmail, "Email1") & " " &
             "WHERE RoleID = @RoleID; " &
             "DECLARE @PersonID integer; " &
             "SELECT @PersonID = PersonID FROM tblCtcRoles WHERE RoleID = @RoleID; " &
             "UPDATE tblCtcPersons SET " &
-            "EntityKey = " & SQLQuotes(strNRIC, DBType.DBStringN) & ", " &
-            "EntityKeyType = @EntityKeyType, " &
-            "FirstName = " & SQLQuotes(strGName, DBType.DBStringN) & ", " &
-            "LastName = " & SQLQuotes(strFName, DBType.DBStringN) & ", " &
-            "DisplayName = " & SQLQuotes(strGName & " " & strFName, DBType.DBStringN) & ", " &
-            "Sex = " & SQLQuotes(IIf(Len(strGender) > 1, Left(strGender, 1), strGender), DBType.DBStringN) & ", " &
-            "BirthdayDD = DATEPART(DAY, CONVERT(Date, " & SQLQuotes(strDateOfBirth, DBType.DBStringN) & ")), " &
-            "BirthdayMM = DATEPART(MONTH, CONVERT(Date, " & SQLQuotes(strDateOfBirth, DBType.DBStringN) & ")), " &
-            "BirthdayYY = DATEPART(YEAR, CONVERT(Date, " & SQLQuotes(strDateOfBirth, DBType.DBStringN) & ")) " &
+            "EntityKey = " & SQLValOrCol(lstEdited.Contains("NRIC"), strNRIC, "EntityKey") & ", " &
+            "EntityKeyType = " & If(lstEdited.Contains("NRIC"), "@EntityKeyType", "EntityKeyType") & ", " &
+            "FirstName = " & SQLValOrCol(lstEdited.Contains("GivenName"), strGName, "FirstName") & ", " &
+            "LastName = " & SQLValOrCol(lstEdited.Contains("FamilyName"), strFName, "LastName") & ", " &
+            "DisplayName = " & SQLDisplayName(lstEdited.Contains("GivenName"), strGName, lstEdited.Contains("FamilyName"), strFName) & ", " &
+            "Sex = " & SQLValOrCol(lstEdited.Contains("Gender"), CStr(IIf(Len(strGender) > 1, Left(strGender, 1), strGender)), "Sex") & ", " &
+            "BirthdayDD = " & If(lstEdited.Contains("DOB"), "DATEPART(DAY, CONVERT(Date, " & SQLQuotes(strDateOfBirth, DBType.DBStringN) & "))", "BirthdayDD") & ", " &
+            "BirthdayMM = " & If(lstEdited.Contains("DOB"), "DATEPART(MONTH, CONVERT(Date, " & SQLQuotes(strDateOfBirth, DBType.DBStringN) & "))", "BirthdayMM") & ", " &
+            "BirthdayYY = " & If(lstEdited.Contains("DOB"), "DATEPART(YEAR, CONVERT(Date, " & SQLQuotes(strDateOfBirth, DBType.DBStringN) & "))", "BirthdayYY") & " " &
             "WHERE PersonID = @PersonID;"
 
-        ModuleLog("strSQL for updating tblEvtRegIndexMain for participant's information." & strSQL, modLogging.SeverityLvl.ErrorNotify)
         If ExecSQLNonQuery(strSQL) = 0 Then
+            ModuleLog("Error updating tblEvtRegIndexMain for participant's information. RegID = " & lngRegID & ", RegIndex = " & intRegIndex, modLogging.SeverityLvl.ErrorNotify)
             SendJSON(ResultCodes.UpdateFailure, "Error updating tblEvtRegMain for participant's information.", , , True)
             Exit Sub
 
@@ -215,6 +217,16 @@ Partial Public Class JSON
 
 
     End Sub
+
+    Private Function SQLValOrCol(ByVal blnEdited As Boolean, ByVal strVal As String, ByVal strCol As String) As String
+        Return If(blnEdited, CStr(SQLQuotes(strVal, DBType.DBStringN)), strCol)
+    End Function
+
+    Private Function SQLDisplayName(ByVal blnGName As Boolean, ByVal strGName As String, ByVal blnFName As Boolean, ByVal strFName As String) As String
+        If blnGName AndAlso blnFName Then Return CStr(SQLQuotes(strGName & " " & strFName, DBType.DBStringN))
+        If Not (blnGName OrElse blnFName) Then Return "DisplayName"
+        Return "ISNULL(" & SQLValOrCol(blnGName, strGName, "FirstName") & ", N'') + N' ' + ISNULL(" & SQLValOrCol(blnFName, strFName, "LastName") & ", N'')"
+    End Function
 
 
 #End Region
