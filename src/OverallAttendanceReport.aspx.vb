@@ -17,7 +17,7 @@ Public Class OverallAttendanceReport
 
         ReportID = NZStr(hdReportID.Value, "")
 
-        If Me.dteTo.SelectedDate > Me.dteFrom.SelectedDate And (Not Me.dteFrom.IsEmpty And Not Me.dteTo.IsEmpty) Then
+        If Me.dteTo.SelectedDate >= Me.dteFrom.SelectedDate And (Not Me.dteFrom.IsEmpty And Not Me.dteTo.IsEmpty) Then
             fmPrintPDF.Attributes("Src") = "PrintHTML.aspx?RP=" & ReportID & "&P1=" & GroupID & "&P2=" & Me.dteFrom.SelectedDate & "&P3=" & Me.dteTo.SelectedDate()
         End If
     End Sub
