@@ -136,7 +136,7 @@ Public Class RegAck
                             Case "singlespouse"
                                 AdultPax += 1
 
-                            Case "swin"
+                            Case "twin"
                                 AdultPax += 1
                             Case "twinspouse"
                                 AdultPax += 1
@@ -188,7 +188,8 @@ Public Class RegAck
 
                         If NZStr(m_DR("FieldName"), "") = "RoomType" And NZStr(m_DR("FieldVal"), "") <> "" Then
 
-                            sbgroupinglist.Append("<table style=""width:100%;margin-bottom:20px;"">")
+                            If sbgroupinglist.Length > 0 Then sbgroupinglist.Append("</tbody></table>")
+                            sbgroupinglist.Append("<table style=""width:100%;margin-bottom:20px;""><thead>")
                             sbgroupinglist.Append("<tr><th rowspan=""2"" style=""text-align:center; width:150px;"">Full Name</th><th rowspan=""2"" style=""text-align:center;"">Mobile</th><th colspan=""2"" style=""text-align:center;"">Passport</th><th colspan=""2"" style=""text-align:center;"">Transportation</th><th rowspan=""2"" style=""text-align:center;"">Category</th><th rowspan=""2"" style=""text-align:center;"">Amount</th></tr>")
                             sbgroupinglist.Append("<tr><th style=""text-align:center;"">Number</th><th style=""text-align:center;"">Expiry</th><th style=""text-align:center;"">To Venue</th><th style=""text-align:center;"">From Venue</th></tr>")
                             sbgroupinglist.Append("</thead><tbody>")
@@ -241,7 +242,7 @@ Public Class RegAck
             regpax.Text = SoleRegPax
 
             'write to js as global variable
-            headjs.Text = "<script type='text/javascript'>window.RID={ ""RegID"": " & m_regid & " };" & "window.PaidUp={ ""PaidUpAmount"": " & NZStr(String.Format("{0:n}", paidup), "") & "};</script>"
+            headjs.Text = "<script type='text/javascript'>window.RID={ ""RegID"": " & m_regid & " };" & "window.PaidUp={ ""PaidUpAmount"": " & NZStr(String.Format(System.Globalization.CultureInfo.InvariantCulture, "{0:F2}", paidup), "") & "};</script>"
 
         End If
 
