@@ -41,11 +41,11 @@ Public Class RegAck_WELDETOR_
                 CurbalAmt = CDbl(dt.Rows(0)("Remainder"))
                 For Each drpd As DataRow In dt.Rows
                     sbpd.Append("<tr>")
-                    sbpd.Append("<td style=""text-align:center;"">" & NZStr(drpd("PayType"), "") & "</td>")
-                    sbpd.Append("<td style=""text-align:center;"">" & NZStr(drpd("PayDetails2"), "") & "</td>")
+                    sbpd.Append("<td style=""text-align:center;"">" & Server.HtmlEncode(NZStr(drpd("PayType"), "")) & "</td>")
+                    sbpd.Append("<td style=""text-align:center;"">" & Server.HtmlEncode(NZStr(drpd("PayDetails2"), "")) & "</td>")
                     sbpd.Append("<td style=""text-align:center;"">" & " SGD $ " & String.Format("{0:n}", drpd("PaidAmt")) & "</td>")
                     sbpd.Append("<td style=""text-align:center;"">" & Format(NZDate(drpd("RecDate"), Now), "dd-MMM-yyyy HH:mm") & "</td>")
-                    sbpd.Append("<td style=""text-align:center;"">" & NZStr(drpd("DisplayName"), "") & "</td>")
+                    sbpd.Append("<td style=""text-align:center;"">" & Server.HtmlEncode(NZStr(drpd("DisplayName"), "")) & "</td>")
                     sbpd.Append("</tr>")
                 Next
                 sbpd.Append("</table>")
@@ -106,7 +106,7 @@ Public Class RegAck_WELDETOR_
                                 AdultPaxCount += 1
                             Case "singlespouse"
                                 AdultPaxCount += 1
-                            Case "swin"
+                            Case "twin"
                                 AdultPaxCount += 1
                             Case "twinspouse"
                                 AdultPaxCount += 1
@@ -151,7 +151,7 @@ Public Class RegAck_WELDETOR_
                         'Comma Room Type
                         If NZStr(dr0("FieldName"), "") = "RoomType" And NZStr(dr0("FieldVal"), "") <> "" Then
 
-                            sbRoom.Append("<table style=""width:100%;margin-bottom:20px;"">")
+                            sbRoom.Append("<table style=""width:100%;margin-bottom:20px;""><thead>")
                             sbRoom.Append("<tr><th rowspan=""2"" style=""text-align:center; width:150px;"">Full Name</th><th rowspan=""2"" style=""text-align:center;"">Mobile</th><th colspan=""2"" style=""text-align:center;"">Passport</th><th colspan=""2"" style=""text-align:center;"">Transportation</th><th rowspan=""2"" style=""text-align:center;"">Category</th><th rowspan=""2"" style=""text-align:center;"">Amount</th></tr>")
                             sbRoom.Append("<tr><th style=""text-align:center;"">Number</th><th style=""text-align:center;"">Expiry</th><th style=""text-align:center;"">To Venue</th><th style=""text-align:center;"">From Venue</th></tr>")
                             sbRoom.Append("</thead><tbody>")
@@ -182,12 +182,11 @@ Public Class RegAck_WELDETOR_
 
                             sbRoom.Append("</td><td style=""text-align:center;"">" & Server.HtmlEncode(NZStr(dr0("Category"), "")) &
                                           "</td><td style=""text-align:center;"">" & "$" & NZDbl(dr0("SumRegAmt"), 0.0) & "</td></tr>")
+                            sbRoom.Append("</tbody></table>")
 
                         End If
 
                     Next
-
-                    sbRoom.Append("</tbody></table>")
 
                     'Comma Room Type
                 End If
