@@ -148,7 +148,7 @@ Public Class RegAckn_Hope_
                 End If
             End If
             ' Runs even when no rows were found, so PaidUpAmount is then written from 0.
-            headjs.Text = "<script type='text/javascript'>window.RID={ ""RegID"": " & intRID & " };window.PaidUp={ ""PaidUpAmount"": " & NZStr(String.Format("{0:n}", decPaidUpAmt), "") & "};</script>"
+            headjs.Text = "<script type='text/javascript'>window.RID={ ""RegID"": " & intRID & " };window.PaidUp={ ""PaidUpAmount"": " & NZStr(decPaidUpAmt.ToString("0.00", System.Globalization.CultureInfo.InvariantCulture), "") & "};</script>"
 
         End If
 
