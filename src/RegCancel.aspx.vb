@@ -125,7 +125,7 @@ Public Class RegCancel
 						' Only rows whose FieldName is RoomType and whose FieldVal is not empty
 						' produce an attendee table.
 						If NZStr(arow("FieldName"), "") = "RoomType" And NZStr(arow("FieldVal"), "") <> "" Then
-							tblBedtypes.Append("<table style=""width:100%;margin-bottom:20px;"">")
+							tblBedtypes.Append("<table style=""width:100%;margin-bottom:20px;""><thead>")
 							tblBedtypes.Append("<tr><th rowspan=""2"" style=""text-align:center; width:150px;"">Full Name</th><th rowspan=""2"" style=""text-align:center;"">Mobile</th><th colspan=""2"" style=""text-align:center;"">Passport</th><th colspan=""2"" style=""text-align:center;"">Transportation</th><th rowspan=""2"" style=""text-align:center;"">Category</th><th rowspan=""2"" style=""text-align:center;"">Amount</th></tr>")
 							tblBedtypes.Append("<tr><th style=""text-align:center;"">Number</th><th style=""text-align:center;"">Expiry</th><th style=""text-align:center;"">To Venue</th><th style=""text-align:center;"">From Venue</th></tr>")
 							tblBedtypes.Append("</thead><tbody>")
@@ -152,10 +152,10 @@ Public Class RegCancel
 								tblBedtypes.Append("<img src='http://portal.example/stg/styles/images/ui/cross-26.png' style='height:20px;width:20px;' />")
 							End If
 							tblBedtypes.Append("</td><td style=""text-align:center;"">" & Server.HtmlEncode(NZStr(arow("Category"), "")) & "</td><td style=""text-align:center;"">" & "$" & NZDbl(arow("SumRegAmt"), 0.0) & "</td></tr>")
+							tblBedtypes.Append("</tbody></table>")
 						End If
 
 					Next
-					tblBedtypes.Append("</tbody></table>")
 				End If
 			End If
 
@@ -171,7 +171,7 @@ Public Class RegCancel
 
 			' The registration number and paid amount are passed to the page script as window.RID
 			' and window.PaidUp.
-			headjs.Text = "<script type='text/javascript'>window.RID={ ""RegID"": " & RegID & " };" & "window.PaidUp={ ""PaidUpAmount"": " & NZStr(String.Format("{0:n}", PaidUpAmount), "") & "};</script>"
+			headjs.Text = "<script type='text/javascript'>window.RID={ ""RegID"": " & RegID & " };" & "window.PaidUp={ ""PaidUpAmount"": " & NZStr(String.Format(System.Globalization.CultureInfo.InvariantCulture, "{0:F2}", PaidUpAmount), "") & "};</script>"
 		End If
 
 	End Sub
