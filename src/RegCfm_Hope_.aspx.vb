@@ -51,12 +51,12 @@ Public Class RegCfm_Hope_
                 For Each objDR As DataRow In rsData.Rows
                     sb_rsArray.Append("<tr>")
 
-                    sb_rsArray.Append("<td style=""text-align:center;"">" & modData.NZStr(objDR("PayType"), "") & "</td>")
-                    sb_rsArray.Append("<td style=""text-align:center;"">" & modData.NZStr(objDR("PayDetails2"), "") & "</td>")
+                    sb_rsArray.Append("<td style=""text-align:center;"">" & Server.HtmlEncode(modData.NZStr(objDR("PayType"), "")) & "</td>")
+                    sb_rsArray.Append("<td style=""text-align:center;"">" & Server.HtmlEncode(modData.NZStr(objDR("PayDetails2"), "")) & "</td>")
                     sb_rsArray.Append("<td style=""text-align:center;"">" & " SGD $ " & String.Format("{0:n}", objDR("PaidAmt")) & "</td>")
 
                     sb_rsArray.Append("<td style=""text-align:center;"">" & Format(modData.NZDate(objDR("RecDate"), Now), "dd-MMM-yyyy HH:mm") & "</td>")
-                    sb_rsArray.Append("<td style=""text-align:center;"">" & modData.NZStr(objDR("DisplayName"), "") & "</td>")
+                    sb_rsArray.Append("<td style=""text-align:center;"">" & Server.HtmlEncode(modData.NZStr(objDR("DisplayName"), "")) & "</td>")
                     sb_rsArray.Append("</tr>")
 
                 Next
@@ -83,13 +83,13 @@ Public Class RegCfm_Hope_
                             intEventGID = modData.NZInt(objDR("EventGID"), 0)
                             strEmail = modData.NZStr(objDR("Email1"), "")
 
-                            mainfirstname1.Text = "<strong>" & modData.NZStr(objDR("DisplayName"), "") & "</strong>"
-                            mainfirstname2.Text = modData.NZStr(objDR("DisplayName"), "")
+                            mainfirstname1.Text = "<strong>" & Server.HtmlEncode(modData.NZStr(objDR("DisplayName"), "")) & "</strong>"
+                            mainfirstname2.Text = Server.HtmlEncode(modData.NZStr(objDR("DisplayName"), ""))
 
                             If Not String.IsNullOrEmpty(modData.NZStr(objDR("Mobile"), "")) Then
-                                maincontactno1.Text = modData.NZStr(objDR("Mobile"), "")
+                                maincontactno1.Text = Server.HtmlEncode(modData.NZStr(objDR("Mobile"), ""))
                             Else
-                                maincontactno1.Text = modData.NZStr(objDR("Tel1"), "")
+                                maincontactno1.Text = Server.HtmlEncode(modData.NZStr(objDR("Tel1"), ""))
                             End If
 
                             eventname1.Text = modData.NZStr(objDR("LongDesc"), "")
@@ -117,11 +117,11 @@ Public Class RegCfm_Hope_
                         amtPayable = amtPayable + modData.NZDbl(objDR("SumRegAmt"), 0.0)
 
                         If Not modData.NZStr(objDR("FieldVal"), "") = "" Then
-                            sb_Group.Append("<table style=""width:100%;margin-bottom:20px;"">")
+                            sb_Group.Append("<table style=""width:100%;margin-bottom:20px;""><thead>")
                             sb_Group.Append("<tr><th rowspan=""2"" style=""text-align:center; width:150px;"">Full Name</th><th rowspan=""2"" style=""text-align:center;"">Mobile</th><th colspan=""2"" style=""text-align:center;"">Date Attending</th><th rowspan=""2"" style=""text-align:center;"">Category</th><th rowspan=""2"" style=""text-align:center;"">Amount</th></tr>")
                             sb_Group.Append("<tr><th style=""text-align:center;"">3 June</th><th style=""text-align:center;"">4 June</th></tr>")
                             sb_Group.Append("</thead><tbody>")
-                            sb_Group.Append("<tr><td style=""text-align:center;"">" & modData.NZStr(objDR("DisplayName"), "") & "</td><td style=""text-align:center;"">" & modData.NZStr(objDR("Mobile"), "") & "</td><td style=""text-align:center;"">")
+                            sb_Group.Append("<tr><td style=""text-align:center;"">" & Server.HtmlEncode(modData.NZStr(objDR("DisplayName"), "")) & "</td><td style=""text-align:center;"">" & Server.HtmlEncode(modData.NZStr(objDR("Mobile"), "")) & "</td><td style=""text-align:center;"">")
 
                             If modData.NZStr(objDR("Custom01"), "") = "3June" Then
                                 sb_Group.Append("<img src='https://events.example/app/styles/images/ui/ok-26.png' style='height:20px;width:20px;' />")
@@ -137,11 +137,11 @@ Public Class RegCfm_Hope_
                                 sb_Group.Append("<img src='https://events.example/app/styles/images/ui/cross-26.png' style='height:20px;width:20px;' />")
                             End If
 
-                            sb_Group.Append("</td><td style=""text-align:center;"">" & modData.NZStr(objDR("Category"), "") & "</td><td style=""text-align:center;"">$" & modData.NZDbl(objDR("SumRegAmt"), 0.0) & "</td></tr>")
+                            sb_Group.Append("</td><td style=""text-align:center;"">" & Server.HtmlEncode(modData.NZStr(objDR("Category"), "")) & "</td><td style=""text-align:center;"">$" & modData.NZDbl(objDR("SumRegAmt"), 0.0) & "</td></tr>")
+                            sb_Group.Append("</tbody></table>")
                         End If
 
                     Next
-                    sb_Group.Append("</tbody></table>")
                 End If
             End If
 
