@@ -62,6 +62,7 @@ Partial Public Class RegisterDateFees
         Dim RegFees1, RegFees2, RegFees3, RegFees4 As TextBox
         Dim txtRegDate1, txtRegDate2, txtRegDate3, txtRegDate4, txtRegTitle1, txtRegTitle2, txtRegTitle3, txtRegTitle4 As TextBox
         Dim lblRoleName As Label
+        Dim blnAllSaved As Boolean = False
 
         GroupID = NZInt(Request.QueryString("GroupID"), 0)
 
@@ -118,13 +119,18 @@ Partial Public Class RegisterDateFees
             ' later roles are not sent.
             If TblStatus.Rows(0)("SuccessBit") = 0 Then
                 lblErr.Text = TblStatus.Rows(0)("OutputResult")
+                blnAllSaved = False
                 Exit For
             Else
-                ' Every successful row registers the same key, so the alert is added only once per
-                ' request.
-                ClientScript.RegisterClientScriptBlock(Me.Page.GetType(), "RegisterDone", "alert('Register Successful.')", True)
+                ' Set on each successful row. The alert is added after the loop, and only when no
+                ' role was rejected.
+                blnAllSaved = True
             End If
 
         Next
+
+        If blnAllSaved Then
+            ClientScript.RegisterClientScriptBlock(Me.Page.GetType(), "RegisterDone", "alert('Register Successful.')", True)
+        End If
     End Sub
 End Class
