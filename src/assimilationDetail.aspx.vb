@@ -87,8 +87,13 @@ Partial Public Class AssimilationDetail1
         ' Blank age boxes are sent as 0 and an "-All-" choice as an empty value, so every
         ' parameter is on each request. Renaming "-All-" means changing both these checks and the
         ' Populate methods.
-        retVal = PrintMain.CrytalReport_Request(asmID, frmat, mExcludeFields, errMsg) _
-        + "&@AgeTo=" + CStr(IIf(txtAgeTo.Text.Trim() = "", 0, txtAgeTo.Text.Trim())) + "&@AgeFrom=" + CStr(IIf(txtAgeFrom.Text.Trim() = "", 0, txtAgeFrom.Text.Trim())) + "&@Location=" + txtLocation.Text.Trim() + "&@Gender=" + IIf(ddlSex.SelectedValue.Trim() = "-All-", "", ddlSex.SelectedValue) + "&@Category=" + IIf(ddlCategory.SelectedValue.Trim() = "-All-", "", ddlCategory.SelectedValue) + "&@Status=" + IIf(ddlStatus.SelectedValue.Trim() = "-All-", "", ddlStatus.SelectedValue) + "&@EntryPoint=" + IIf(ddlEntryPoint.SelectedValue.Trim() = "-All-", "", ddlEntryPoint.SelectedValue)
+        retVal = PrintMain.CrytalReport_Request(asmID, frmat, mExcludeFields, errMsg)
+        If errMsg <> "" Then
+            ClientScript.RegisterStartupScript(Me.GetType(), "rptErr", "alert('" + System.Web.HttpUtility.JavaScriptStringEncode(errMsg) + "');", True)
+            Exit Sub
+        End If
+        retVal = retVal _
+        + "&@AgeTo=" + CStr(IIf(txtAgeTo.Text.Trim() = "", 0, Uri.EscapeDataString(txtAgeTo.Text.Trim()))) + "&@AgeFrom=" + CStr(IIf(txtAgeFrom.Text.Trim() = "", 0, Uri.EscapeDataString(txtAgeFrom.Text.Trim()))) + "&@Location=" + Uri.EscapeDataString(txtLocation.Text.Trim()) + "&@Gender=" + Uri.EscapeDataString(CStr(IIf(ddlSex.SelectedValue.Trim() = "-All-", "", ddlSex.SelectedValue))) + "&@Category=" + Uri.EscapeDataString(CStr(IIf(ddlCategory.SelectedValue.Trim() = "-All-", "", ddlCategory.SelectedValue))) + "&@Status=" + Uri.EscapeDataString(CStr(IIf(ddlStatus.SelectedValue.Trim() = "-All-", "", ddlStatus.SelectedValue))) + "&@EntryPoint=" + Uri.EscapeDataString(CStr(IIf(ddlEntryPoint.SelectedValue.Trim() = "-All-", "", ddlEntryPoint.SelectedValue)))
         ' Pointing the frame at the new URL loads the filtered report.
         rptframe.Attributes("Src") = retVal
     End Sub
