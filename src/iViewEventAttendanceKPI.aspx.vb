@@ -58,6 +58,7 @@ Public Class EventAttendanceKPI
         Select Case ddlreporttype.SelectedValue
             Case "Weekly"
                 ddlweekly.Visible = True
+                bindWeek(ddlyearly.SelectedValue)
                 ddlmonthly.Visible = False
                 ddlquarterly.Visible = False
                 ddlyearly.Visible = True
