@@ -84,13 +84,13 @@ L0:
         If Len(ParentSubmitData) > 0 Then
             strjs = "if (window.opener && !window.opener.closed) {" & _
                          "if (window.opener.document.getElementById('hRefresh') != null) {" & _
-                         "window.opener.document.getElementById('hRefresh').value='" & Replace(Replace(ParentSubmitData, "/", "//"), "'", "/'") & "'; window.opener.document.forms[0].submit();" & _
+                         "window.opener.document.getElementById('hRefresh').value='" & HttpUtility.JavaScriptStringEncode(ParentSubmitData) & "'; window.opener.document.forms[0].submit();" & _
                          "}" & _
                          "}"
         End If
 
         If Len(Message) > 0 Then
-            strjs = IIf(Len(strjs) > 0, strjs & vbCrLf, "") & "alert('" & Replace(Replace(Message, "/", "//"), "'", "/'") & "');"
+            strjs = IIf(Len(strjs) > 0, strjs & vbCrLf, "") & "alert('" & HttpUtility.JavaScriptStringEncode(Message) & "');"
         End If
 
         strjs = IIf(Len(strjs) > 0, strjs & vbCrLf, "") & "self.close();"
@@ -109,13 +109,13 @@ L0:
         If Len(ParentSubmitData) > 0 Then
             strjs = "if (window.opener && !window.opener.closed) {" & _
                  "if (window.opener.document.getElementById('hRefresh') != null) {" & _
-                 "window.opener.document.getElementById('hRefresh').value='" & Replace(Replace(ParentSubmitData, "/", "//"), "'", "/'") & "'; window.opener.document.forms[0].submit();" & _
+                 "window.opener.document.getElementById('hRefresh').value='" & HttpUtility.JavaScriptStringEncode(ParentSubmitData) & "'; window.opener.document.forms[0].submit();" & _
                  "}" & _
                  "}"
         End If
 
         If Len(Message) > 0 Then
-            strjs = IIf(Len(strjs) > 0, strjs & vbCrLf, "") & "alert('" & Replace(Replace(Message, "/", "//"), "'", "/'") & "');"
+            strjs = IIf(Len(strjs) > 0, strjs & vbCrLf, "") & "alert('" & HttpUtility.JavaScriptStringEncode(Message) & "');"
         End If
 
         strjs = IIf(Len(strjs) > 0, strjs & vbCrLf, "") & "document.location.href='" & URL & "';"
