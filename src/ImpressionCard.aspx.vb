@@ -269,6 +269,7 @@ Err_Handler:
 
         MS_OthersTxt.Text = ""
         Select Case LCase(MaritalStatus)
+            Case ""
             Case "single" : MS_Single.Checked = True
             Case "married" : MS_Married.Checked = True
             Case "divorced" : MS_Divorced.Checked = True
@@ -515,6 +516,7 @@ Err_Handler:
             If RoleID <= 0 Then
                 ' Create a new Person first - this creates the associated roleID too
                 RoleID = NZInt(iContact.iContact.CreatePersonRoleContact3(NZStr(rblTitle.SelectedValue, ""), FirstName.Text, MiddleName.Text, LastName.Text, , PastoralTxtVal, , , , , , , "Default", , , , , , , , , , , , , , , , , , , lblError.Text, iContact.iContact.PersonRoleContactReturn.RoleIDOnly), 0)
+                ViewState("RoleID") = RoleID
             End If
 
             PersonID = NZInt(ExecSQLScalar("SELECT PersonID FROM tblCtcRoles WHERE RoleID=" & RoleID, 240, False, ""), 0)

@@ -517,6 +517,7 @@ ErrHandler:
                 Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, _
                 Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, _
                 lblError.Text, iContact.iContact.PersonRoleContactReturn.RoleID), 0)
+            ViewState("RoleID") = RoleID
         End If
 
         'Get personID
