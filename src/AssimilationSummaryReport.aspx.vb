@@ -22,6 +22,10 @@ Public Class AssimilationSummaryReport
         sErrMsg = ""
 
         sReportParams = String.Concat(CrytalReport_Request(sReportID, sPrintFormat, sRecordSelectionFormula, sErrMsg), "&@year=", txtYear.Text)
+        If Not String.IsNullOrEmpty(sErrMsg) Then
+            ClientScript.RegisterStartupScript(Me.GetType(), "RptErr", "alert('" & System.Web.HttpUtility.JavaScriptStringEncode(sErrMsg) & "');", True)
+            Exit Sub
+        End If
         Me.rptframe.Attributes("Src") = sReportParams
     End Sub
 End Class

@@ -36,6 +36,10 @@ Partial Class EventCourseDetailsReport
         ' The group filter is appended to the URL that CrytalReport_Request returns. The frame
         ' then loads the PDF after each postback.
         Dim strSrc As String = CrytalReport_Request(myRID, OutputFormat, strPassKey, ErrMessage) & "&@GroupID=" & GroupID
+        If Not String.IsNullOrEmpty(ErrMessage) Then
+            ClientScript.RegisterStartupScript(Me.GetType(), "RptErr", "alert('" & System.Web.HttpUtility.JavaScriptStringEncode(ErrMessage) & "');", True)
+            Exit Sub
+        End If
         rptframe.Attributes("Src") = strSrc
     End Sub
 End Class
