@@ -135,7 +135,7 @@ Public Class RegCfm
                         ' row gets its own header.
                         If nzStr(dr("FieldName"), "") = "RoomType" And nzStr(dr("FieldVal"), "") <> "" Then
 
-                            resultText.Append("<table style=""width:100%;margin-bottom:20px;"">")
+                            resultText.Append("<table style=""width:100%;margin-bottom:20px;""><thead>")
                             resultText.Append("<tr><th rowspan=""2"" style=""text-align:center; width:50px;"">Event ID</th><th rowspan=""2"" style=""text-align:center; width:150px;"">Full Name</th><th rowspan=""2"" style=""text-align:center;"">Mobile</th><th colspan=""2"" style=""text-align:center;"">Passport</th><th colspan=""2"" style=""text-align:center;"">Transportation</th><th rowspan=""2"" style=""text-align:center;"">Category</th><th rowspan=""2"" style=""text-align:center;"">Amount</th></tr>")
                             resultText.Append("<tr><th style=""text-align:center;"">Number</th><th style=""text-align:center;"">Expiry</th><th style=""text-align:center;"">To Venue</th><th style=""text-align:center;"">From Venue</th></tr>")
                             resultText.Append("</thead><tbody>")
@@ -167,10 +167,10 @@ Public Class RegCfm
                             ' This amount uses default number-to-text conversion rather than
                             ' "{0:n}", so 1500 shows as "$1500", not "$1,500.00".
                             resultText.Append("</td><td style=""text-align:center;"">" & Server.HtmlEncode(nzStr(dr("Category"), "")) & "</td><td style=""text-align:center;"">$" & nzDbl(dr("SumRegAmt"), 0) & "</td></tr>")
+                            resultText.Append("</tbody></table>")
 
                         End If
                     Next
-                    resultText.Append("</tbody></table>")
 
                 End If
             End If
