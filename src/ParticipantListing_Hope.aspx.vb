@@ -46,7 +46,8 @@ Public Class ParticipantListing_Hope
         While i < dtData.Rows.Count
             For k = 0 To dtData.Columns.Count - 1
                 '--get data in string
-                sb.Append(dtData.Rows(i)(k).ToString().Replace(",", ";") & ",")
+                Dim strField As String = dtData.Rows(i)(k).ToString().Replace(",", ";")
+                sb.Append(If(strField.IndexOfAny({""""c, ControlChars.Cr, ControlChars.Lf}) >= 0, """" & strField.Replace("""", """""") & """", strField) & ",")
             Next
             'added this line for new row
             sb.Append(vbCr & vbLf)
