@@ -56,6 +56,10 @@ Public Class AttendanceTests
         Dim History = Leader.GetText("AttendanceHistory.aspx?GroupID=" & GroupID)
         Assert.Contains("EventAttendance.aspx?GroupID=" & GroupID & "&amp;CID=" & CID, History)
         Assert.Matches("id=""dgAttendanceHistory_i0_lblTotal"">(0 / )?5<", History)
+        Dim Visitor = Db.NewPerson("Vic " & Name)
+        Db.Scalar("INSERT INTO tblCtcGroupRoles (TagName, GroupID, RoleName, GroupRoleBitMask) VALUES (@p1, @p0, 'Non Member', 0); INSERT INTO tblCtcRoleTags (RoleID, TagName) VALUES (@p2, @p1)", GroupID, Name & "-X", Visitor)
+        Leader.PostBack("EventAttendance.aspx?GroupID=" & GroupID & "&CID=" & CID, New Dictionary(Of String, String) From {{"__EVENTTARGET", "Resync"}}, Reopened)
+        Assert.Equal("00IM", CStr(Db.Scalar("SELECT Status FROM tblCtcContactInfo WHERE ContactID=@p0 AND RoleID=@p1", CID, Visitor)))
     End Sub
 
     <Fact>

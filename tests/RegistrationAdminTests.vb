@@ -56,12 +56,14 @@ Public Class RegistrationAdminTests
     <Fact>
     Public Sub ParticipantEditsReachTheParticipantList()
         Dim Site As New Site
-        Dim RegID As Integer = RegisterOne(Site)
+        Evt.Register(Site, ",[""Remarks|1"",""vegetarian""],[""Email|2"",""ben@example.org""]")
+        Dim RegID As Integer = CInt(Db.Scalar("SELECT MAX(RegID) FROM tblEvtRegistration WHERE EventGID=@p0", Evt.EventGID))
         Site.Json("JSON.ashx", "UpdateParticipant", "{""RegID"":" & RegID & ",""RegIndex"":2,""EditData"":[{""FieldName"":""GivenName"",""FieldVal"":""Benny""},{""FieldName"":""FamilyName"",""FieldVal"":""Lee""}]}")
         Site.Json("JSON.ashx", "UpdateRegIndexAllRemarks", "{""RegID"":" & RegID & ",""FieldName"":""Remarks"",""Val"":""no pork""}")
         Dim Rows = Site.Json("JSON.ashx", "GetParticipantListing", "{""EGID"":""" & Evt.EventGID & """,""SearchTxt"":""" & RegID & """}").GetProperty("Data").GetProperty("Tbl").GetProperty("Rows")
         Assert.Contains(Rows.EnumerateArray(), Function(R) R(2).GetString() = "Benny Lee")
         Assert.Equal("no pork", CStr(Db.Scalar("SELECT FieldVal FROM tblEvtRegIndexAll WHERE RegID=@p0 AND FieldName='Remarks'", RegID)))
+        Assert.Equal("ben@example.org", CStr(Db.Scalar("SELECT Email FROM tblEvtRegIndexMain WHERE RegID=@p0 AND RegIndex=2", RegID)))
     End Sub
 
     <Fact>

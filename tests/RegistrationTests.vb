@@ -1,4 +1,5 @@
 Imports System.Text.Json
+Imports System.Text.RegularExpressions
 Imports Xunit
 
 ''' <summary>An event with priced room options and a promo code, as its set-up would hold it.</summary>
@@ -97,7 +98,9 @@ Public Class RegistrationTests
     Public Sub ReceiptPagesShowTheRegistrant(ByVal Page As String)
         Dim Site As New Site
         Dim Url As String = Evt.Register(Site, ",[""Group|1"",""1|2""],[""GRP_GrpMatrix|1"",""grp_Family of 2""]").GetProperty("Data").GetString()
-        Assert.Contains("Ann Lee", Site.GetText(Page & ".aspx" & Url.Substring(Url.IndexOf("?"c))))
+        Dim Html As String = Site.GetText(Page & ".aspx" & Url.Substring(Url.IndexOf("?"c)))
+        Assert.Contains("Ann Lee", Html)
+        Assert.Equal(Regex.Matches(Html, "<table\b").Count, Regex.Matches(Html, "</table>").Count)
     End Sub
 
 End Class

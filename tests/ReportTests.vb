@@ -129,7 +129,7 @@ Public Class ReportTests
     End Sub
 
     <Fact>
-    Public Sub OverallReport_OpensPrintHtmlOnlyForAForwardRange()
+    Public Sub OverallReport_OpensPrintHtmlUnlessTheRangeRunsBackwards()
         Dim Fields As New Dictionary(Of String, String) From {{"dteFrom", "2026-06-01"}, {"dteTo", "2026-06-30"}}
         Dim Src = Generate("OverallAttendanceReport.aspx?GroupID=" & GroupID, Fields, "btnGenerate", "fmPrintPDF")
         Assert.StartsWith("PrintHTML.aspx?RP=OverallAttendance&P1=" & GroupID & "&P2=", Src)
@@ -137,6 +137,7 @@ Public Class ReportTests
         Assert.Contains("Report OverallAttendance", Report)
         Assert.Contains("Param1: " & GroupID, Report)
         Assert.Contains("Recipients: Target LIKE N&#39;%&#39;", Report)
+        Assert.StartsWith("PrintHTML.aspx?", Generate("OverallAttendanceReport.aspx?GroupID=" & GroupID, New Dictionary(Of String, String) From {{"dteFrom", "2026-06-15"}, {"dteTo", "2026-06-15"}}, "btnGenerate", "fmPrintPDF"))
         Fields = New Dictionary(Of String, String) From {{"dteFrom", "2026-06-30"}, {"dteTo", "2026-06-01"}, {"btnGenerate", "x"}}
         Dim Html = User.PostBack("OverallAttendanceReport.aspx?GroupID=" & GroupID, Fields).Content.ReadAsStringAsync().Result
         Assert.DoesNotMatch("id=""fmPrintPDF""[^>]*src=", Html)
