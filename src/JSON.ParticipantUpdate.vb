@@ -61,7 +61,7 @@ Partial Public Class JSON
 
         Dim lstEdited As New List(Of String)
         For intI As Integer = 0 To UBound(Data.EditData)
-            lstEdited.Add(CStr(Data.EditData(intI).FieldName))
+            lstEdited.Add(Data.EditData(intI).FieldName)
             Select Case Data.EditData(intI).FieldName
                 Case "GivenName"
                     strGName = NZStr(Data.EditData(intI).FieldVal, "")
@@ -175,7 +175,7 @@ Partial Public Class JSON
             "UPDATE tblEvtRegIndexMain SET FirstName = " & SQLValOrCol(lstEdited.Contains("GivenName"), strGName, "FirstName") & ", " &
             "LastName = " & SQLValOrCol(lstEdited.Contains("FamilyName"), strFName, "LastName") & ", " &
             "DisplayName = " & SQLDisplayName(lstEdited.Contains("GivenName"), strGName, lstEdited.Contains("FamilyName"), strFName) & ", " &
-            "Sex = " & SQLValOrCol(lstEdited.Contains("Gender"), CStr(IIf(Len(strGender) > 1, Left(strGender, 1), strGender)), "Sex") & ", " &
+            "Sex = " & SQLValOrCol(lstEdited.Contains("Gender"), IIf(Len(strGender) > 1, Left(strGender, 1), strGender), "Sex") & ", " &
             "BirthDate = " & SQLValOrCol(lstEdited.Contains("DOB"), strDateOfBirth, "BirthDate") & ", " &
             "Tel = " & SQLValOrCol(lstEdited.Contains("ContactNo") OrElse lstEdited.Contains("Tel"), strPhone, "Tel") & ", " &
             "Email = " & SQLValOrCol(lstEdited.Contains("Email"), strEmail, "Email") & ", " &
@@ -198,7 +198,7 @@ Partial Public Class JSON
             "FirstName = " & SQLValOrCol(lstEdited.Contains("GivenName"), strGName, "FirstName") & ", " &
             "LastName = " & SQLValOrCol(lstEdited.Contains("FamilyName"), strFName, "LastName") & ", " &
             "DisplayName = " & SQLDisplayName(lstEdited.Contains("GivenName"), strGName, lstEdited.Contains("FamilyName"), strFName) & ", " &
-            "Sex = " & SQLValOrCol(lstEdited.Contains("Gender"), CStr(IIf(Len(strGender) > 1, Left(strGender, 1), strGender)), "Sex") & ", " &
+            "Sex = " & SQLValOrCol(lstEdited.Contains("Gender"), IIf(Len(strGender) > 1, Left(strGender, 1), strGender), "Sex") & ", " &
             "BirthdayDD = " & If(lstEdited.Contains("DOB"), "DATEPART(DAY, CONVERT(Date, " & SQLQuotes(strDateOfBirth, DBType.DBStringN) & "))", "BirthdayDD") & ", " &
             "BirthdayMM = " & If(lstEdited.Contains("DOB"), "DATEPART(MONTH, CONVERT(Date, " & SQLQuotes(strDateOfBirth, DBType.DBStringN) & "))", "BirthdayMM") & ", " &
             "BirthdayYY = " & If(lstEdited.Contains("DOB"), "DATEPART(YEAR, CONVERT(Date, " & SQLQuotes(strDateOfBirth, DBType.DBStringN) & "))", "BirthdayYY") & " " &
@@ -219,11 +219,11 @@ Partial Public Class JSON
     End Sub
 
     Private Function SQLValOrCol(ByVal blnEdited As Boolean, ByVal strVal As String, ByVal strCol As String) As String
-        Return If(blnEdited, CStr(SQLQuotes(strVal, DBType.DBStringN)), strCol)
+        Return If(blnEdited, SQLQuotes(strVal, DBType.DBStringN), strCol)
     End Function
 
     Private Function SQLDisplayName(ByVal blnGName As Boolean, ByVal strGName As String, ByVal blnFName As Boolean, ByVal strFName As String) As String
-        If blnGName AndAlso blnFName Then Return CStr(SQLQuotes(strGName & " " & strFName, DBType.DBStringN))
+        If blnGName AndAlso blnFName Then Return SQLQuotes(strGName & " " & strFName, DBType.DBStringN)
         If Not (blnGName OrElse blnFName) Then Return "DisplayName"
         Return "ISNULL(" & SQLValOrCol(blnGName, strGName, "FirstName") & ", N'') + N' ' + ISNULL(" & SQLValOrCol(blnFName, strFName, "LastName") & ", N'')"
     End Function
