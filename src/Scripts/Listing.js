@@ -31,18 +31,15 @@ function listingAct(box, act, tbl, row) {
         var reason = prompt('Reason for cancelling registration ' + col('RegID'));
         if (reason) jsonPost('CancelRegistration', { InvoiceID: col('InvoiceRecID'), Reason: reason }, after);
     } else if (act === 'Edit') {
-        // UpdateParticipant writes every column from what it is sent, so the participant's other
-        // current values (those the registration holds) go back with the new name.
+        // The prompts start from the participant's current name. UpdateParticipant changes only
+        // the fields it is sent.
         jsonPost('GetDetailByID', { RID: col('RegID') }, function (reply) {
             var d = reply.Data.Tbl, p = d.Rows.filter(function (r) { return r[d.Cols.indexOf('RegIndex')] == col('RegIndex'); })[0];
             var cur = function (name) { var v = p[d.Cols.indexOf(name)]; return v === null ? '' : String(v); };
             var given = prompt('Given name', cur('FirstName')), family = prompt('Family name', cur('LastName'));
             if (given === null || family === null) return;
-            var edit = [{ FieldName: 'GivenName', FieldVal: given }, { FieldName: 'FamilyName', FieldVal: family }];
-            [['Gender', 'Sex'], ['DOB', 'BirthDate'], ['Tel', 'Tel'], ['Email', 'Email'], ['NRIC', 'EntityKey'], ['NOKName', 'NOKName'], ['NOKContactNo', 'NOKContactNo']].forEach(function (f) {
-                if (cur(f[1])) edit.push({ FieldName: f[0], FieldVal: cur(f[1]) });
-            });
-            jsonPost('UpdateParticipant', { RegID: col('RegID'), RegIndex: col('RegIndex'), EditData: edit }, after);
+            jsonPost('UpdateParticipant', { RegID: col('RegID'), RegIndex: col('RegIndex'),
+                EditData: [{ FieldName: 'GivenName', FieldVal: given }, { FieldName: 'FamilyName', FieldVal: family }] }, after);
         });
     }
 }

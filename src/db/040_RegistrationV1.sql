@@ -148,8 +148,7 @@ RETURN (SELECT RoleID, PersonID, DisplayName, GroupID FROM dbo.fnCtc_GetLoginMem
 GO
 -- The participants of a registration.
 CREATE FUNCTION dbo.tfEvt_GetRegDetailByID (@RegID int) RETURNS TABLE AS
-RETURN (SELECT M.RegID, M.RegIndex, M.DisplayName, M.FirstName, M.LastName, M.Email, M.Mobile, M.Tel, M.Sex, M.IndexCategory,
-    M.EntityKey, M.BirthDate, M.NOKName, M.NOKContactNo
+RETURN (SELECT M.RegID, M.RegIndex, M.DisplayName, M.FirstName, M.LastName, M.Email, M.Mobile, M.Tel, M.Sex, M.IndexCategory
     FROM dbo.tblEvtRegIndexMain M WHERE M.RegID = @RegID)
 GO
 -- Registers a user for a course (GroupID) in RoleName; ResultMsg tells the outcome.
