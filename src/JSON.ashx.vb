@@ -206,6 +206,17 @@ Partial Public Class JSON
                     Exit Sub
                 End If
 
+                If modData.NZInt(IGWebAppSecure.Main.GetCurrentLoginID(), 0) <= 0 Then
+                    modJSON.SendJSON(modJSON.ResultCodes.NoAccess_LoginRequired, "Login is required for registration (registration may not have been configured properly) - please check with support.")
+                    Exit Sub
+                End If
+
+                SQL_1 = "SELECT COUNT(*) FROM tblCtcRegDetails WHERE RegCloseDate<=GETDATE() AND EventGID=" & EGID
+                If modData.ExecSQLScalar(SQL_1) > 0 Then
+                    modJSON.SendJSON(modJSON.ResultCodes.NoAccess_RegistrationClosed, "Registration already closed - Thank You.")
+                    Exit Sub
+                End If
+
                 Dim SQL_RegisterHead As String = "INSERT INTO tblCtcRegistration (EventGID,RawJson,RegRoleName,CreatedBy,CreatedDate"
                 Dim SQL_RegisterValues As String = "VALUES (" & EGID & "," & modData.SQLQuotes(Params, modData.DBType.DBStringN) & ",''," & modData.NZInt(IGWebAppSecure.Main.GetCurrentLoginID(), 0) & ",GETDATE()"
                 Dim SQL_RegOth As String = "", FieldCnt As Integer = 0
@@ -252,16 +263,6 @@ Partial Public Class JSON
                     End If
                 End If
 
-                If modData.NZInt(IGWebAppSecure.Main.GetCurrentLoginID(), 0) <= 0 Then
-                    modJSON.SendJSON(modJSON.ResultCodes.NoAccess_LoginRequired, "Login is required for registration (registration may not have been configured properly) - please check with support.")
-                    Exit Sub
-                End If
-
-                SQL_1 = "SELECT COUNT(*) FROM tblCtcRegDetails WHERE RegCloseDate<=GETDATE() AND EventGID=" & EGID
-                If modData.ExecSQLScalar(SQL_1) > 0 Then
-                    modJSON.SendJSON(modJSON.ResultCodes.NoAccess_RegistrationClosed, "Registration already closed - Thank You.")
-                    Exit Sub
-                End If
                 modJSON.SendJSON(modJSON.ResultCodes.Success, "", RegistrationID)
 
             Case "GetDetailByID"
@@ -291,6 +292,17 @@ Partial Public Class JSON
 
                 If Len(RegCat) <= 0 Then
                     modJSON.SendJSON(modJSON.ResultCodes.NoAccess_Param, "Registration category (RegCat) is a mandatory field that needs to be specified (registration may not have been configured properly) - please check with support.")
+                    Exit Sub
+                End If
+
+                If modData.NZInt(IGWebAppSecure.Main.GetCurrentLoginID(), 0) <= 0 Then
+                    modJSON.SendJSON(modJSON.ResultCodes.NoAccess_LoginRequired, "Login is required for registration (registration may not have been configured properly) - please check with support.")
+                    Exit Sub
+                End If
+
+                SQL_1 = "SELECT COUNT(*) FROM tblCtcRegDetails WHERE RegCloseDate<=GETDATE() AND EventGID=" & EGID
+                If modData.ExecSQLScalar(SQL_1) > 0 Then
+                    modJSON.SendJSON(modJSON.ResultCodes.NoAccess_RegistrationClosed, "Registration already closed - Thank You.")
                     Exit Sub
                 End If
 
@@ -354,17 +366,6 @@ Partial Public Class JSON
                         modJSON.SendJSON(modJSON.ResultCodes.NoAccess_SaveOthFailed, "Error saving other registration data - please check with support.")
                         Exit Sub
                     End If
-                End If
-
-                If modData.NZInt(IGWebAppSecure.Main.GetCurrentLoginID(), 0) <= 0 Then
-                    modJSON.SendJSON(modJSON.ResultCodes.NoAccess_LoginRequired, "Login is required for registration (registration may not have been configured properly) - please check with support.")
-                    Exit Sub
-                End If
-
-                SQL_1 = "SELECT COUNT(*) FROM tblCtcRegDetails WHERE RegCloseDate<=GETDATE() AND EventGID=" & EGID
-                If modData.ExecSQLScalar(SQL_1) > 0 Then
-                    modJSON.SendJSON(modJSON.ResultCodes.NoAccess_RegistrationClosed, "Registration already closed - Thank You.")
-                    Exit Sub
                 End If
 
                 Dim LoginID As Integer = 0

@@ -147,6 +147,16 @@ Public Class CourseTests
     End Sub
 
     <Fact>
+    Public Sub RegistrationWithoutALoginIsRefusedAndStoresNothing()
+        Dim Name As String = Db.Unique("Anon")
+        For Each Action As String In {"RegisterConference", "Register"}
+            Dim Reply = New Site().Json("JSON.ashx", Action, "{""EGID"":" & Course.GroupID & ",""RegCat"":""Participant"",""RegDetails"":[{""FieldName"":""given_name"",""FieldData"":""" & Name & """},{""FieldName"":""Diet"",""FieldData"":""Halal""}]}")
+            Assert.StartsWith("Login is required", Reply.GetProperty("ResultMsg").GetString())
+        Next
+        Assert.Equal(0, CInt(Db.Scalar("SELECT COUNT(*) FROM tblCtcRegistration WHERE FirstName=@p0", Name)))
+    End Sub
+
+    <Fact>
     Public Sub RegisteringAMemberRunsTheSignUpProcedure()
         Dim Login As Integer = Db.NewLoginID()
         Dim Name As String = Db.Unique("Dee")
