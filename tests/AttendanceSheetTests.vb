@@ -31,7 +31,7 @@ Public Class AttendanceSheetTests
     Private Function Save(Optional ByVal AttDate As String = Nothing) As JsonElement
         Dim Sheet = JsonNode.Parse(Load().GetProperty("Data").GetRawText())
         For Each P In Sheet("RoleGroup")(0)("Persons").AsArray()
-            If P("Name").GetValue(Of String)().StartsWith("Ann") Then P("Att") = "PP"
+            P("Att") = If(P("Name").GetValue(Of String)().StartsWith("Ann"), "PP", Nothing)
         Next
         Sheet("RoleGroup")(1)("Persons").AsArray().Add(JsonNode.Parse("{""Role"":""1st Time Visitor"",""RID"":0,""PID"":0,""Name"":""Vic " & Name & """,""Surname"":""Vic"",""GivenName"":""Tor"",""Att"":""P0""}"))
         If AttDate IsNot Nothing Then Sheet("AttDate") = AttDate
@@ -73,6 +73,10 @@ Public Class AttendanceSheetTests
         Assert.Equal("PP", Again.GetProperty("RoleGroup")(0).GetProperty("Persons")(1).GetProperty("Att").GetString())
         Assert.False(Again.GetProperty("IsLocked").GetBoolean())
         Assert.DoesNotContain("1 Jan 0001", Again.GetProperty("DateSelOpt").GetRawText())
+        ' Saving the sheet again brings its summary row up to date.
+        Db.Scalar("INSERT INTO tblCtcRoleTags (RoleID, TagName) VALUES (@p0, @p1)", Db.NewPerson("Lin " & Name), Name & "-L")
+        Assert.Equal(0, Leader.Json("JSON.ashx", "SaveAtt", Again.GetRawText()).GetProperty("ResultCode").GetInt32())
+        Assert.Contains("Lin " & Name, CStr(Db.Scalar("SELECT LeaderName FROM tblCtcAttendanceReportSummary WHERE ContactID=@p0", CID)))
     End Sub
 
     <Fact>
