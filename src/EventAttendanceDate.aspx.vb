@@ -80,7 +80,7 @@ Public Class EventAttendanceDate
                                    "TargetDate=" & SQLQuotes(dtFrom.SelectedDate, DBType.DBDateTime) & "," &
                                    "EndDate=" & SQLQuotes(dtTo.SelectedDate, DBType.DBDateTime) & "," &
                                    "Subject=CASE WHEN LEN(" & SQLQuotes(GetSubject(), DBType.DBStringN) & ")>0 THEN " & SQLQuotes(GetSubject(), DBType.DBStringN) & " ELSE Subject END " &
-                                   "WHERE ContactID=" & ContactID
+                                   "WHERE ContactID=" & ContactID & " AND Misc=" & SQLQuotes(GroupID, DBType.DBStringN)
             If ExecSQLNonQuery(strSQL, 240, False, "") > 0 Then
                 Page.ClientScript.RegisterClientScriptBlock(Type.GetType("System.String"), "OnClick", "<script language='javascript'>alert('Attendance details successfully updated'); self.close();</script>")
             Else
@@ -164,7 +164,7 @@ Public Class EventAttendanceDate2
             Dim strSQL As String = "UPDATE tblCtcContact SET " &
                                    "TargetDate=" & SQLQuotes(dtFrom.SelectedDate, DBType.DBDateTime) & "," &
                                    "EndDate=" & SQLQuotes(dtTo.SelectedDate, DBType.DBDateTime) & " " &
-                                   "WHERE ContactID=" & ContactID
+                                   "WHERE ContactID=" & ContactID & " AND Misc=" & SQLQuotes(GroupID, DBType.DBStringN)
             If ExecSQLNonQuery(strSQL, 240, False, "") > 0 Then
                 Page.ClientScript.RegisterClientScriptBlock(Type.GetType("System.String"), "OnClick", "<script language='javascript'>alert('Attendance date successfully updated'); self.close();</script>")
             Else
