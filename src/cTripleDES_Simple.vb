@@ -1,16 +1,19 @@
+Imports System.Configuration
 Imports System.Security.Cryptography
 Imports System.Text
 
 ''' <summary>
 ''' URL-safe TripleDES of short texts such as registration ids, keyed by a text (callers use
-''' "EVT" &amp; the application path). A text encrypted with an expiry no longer decrypts after it.
+''' "EVT" &amp; the application path) together with the site's secret AppSettings("EncryptionKey"),
+''' so that knowing the path is not enough to make or read an id. A text encrypted with an expiry
+''' no longer decrypts after it.
 ''' </summary>
 Public Class cTripleDES_Simple
 
     Private Shared Function Algorithm(ByVal Key As String) As TripleDES
         Dim TDES As TripleDES = TripleDES.Create()
         Using Hash As MD5 = MD5.Create()
-            TDES.Key = Hash.ComputeHash(Encoding.UTF8.GetBytes(Key))
+            TDES.Key = Hash.ComputeHash(Encoding.UTF8.GetBytes(ConfigurationManager.AppSettings("EncryptionKey") & Key))
         End Using
         TDES.IV = New Byte(7) {}
         Return TDES
